@@ -10,8 +10,29 @@ Namespace Casino
         End Enum
 
         Private WithEvents m_btnOK As CGButton
-        Private m_lblMessage As AlignAndClickableLabel
-        Private m_sndMsgBox As Sound
+        Private m_lblMessage As Label
+        Private m_sndMsgBox As SoundEffect
+
+        ''' <summary>
+        ''' Centred over the game and hidden until ShowDialog.
+        ''' </summary>
+        Public Sub New(ByVal parent As Game)
+            MyBase.New("MsgBox")
+            ' A size other than the panel's default raises Resize, which makes the face.
+            Me.Bounds = New Rectangle(20, 84, 200, 92)
+
+            m_lblMessage = New Label()
+            m_lblMessage.Bounds = New Rectangle(8, 8, 184, 52)
+            m_lblMessage.BackColor = Color.White
+            m_lblMessage.TextAlign = ContentAlignment.MiddleCenter
+            m_lblMessage.Parent = Me
+            m_btnOK = New CGButton(Me, "OK", New Rectangle(81, 64, 38, 20))
+            m_sndMsgBox = New SoundEffect("MsgBox.wav")
+
+            ' The parent must be set before Enabled changes, since the change reaches the game.
+            Me.Parent = parent
+            Me.Enabled = False
+        End Sub
 
         ''' <summary>
         ''' Returns at once. Enabling the dialog shows it and disables the game's buttons until OK

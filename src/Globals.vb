@@ -1,0 +1,84 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Resources
+
+''' <summary>
+''' What every game shares: the resources, the voice switch, the random generator, the card enums
+''' and the constants.
+''' </summary>
+Friend Module Globals
+
+    ''' <summary>
+    ''' The files of src/Resources, embedded under their plain file names.
+    ''' </summary>
+    Public RM As ResourceManager = New EmbeddedFiles()
+
+    ''' <summary>
+    ''' When on, the games speak their calls (VoicePlay).
+    ''' </summary>
+    Public Voices As Boolean = True
+
+    Public RND As Random = New Random()
+
+    Public Enum FaceValue As Integer
+        Ace = 1
+        Two = 2
+        Three = 3
+        Four = 4
+        Five = 5
+        Six = 6
+        Seven = 7
+        Eight = 8
+        Nine = 9
+        Ten = 10
+        Jack = 11
+        Queen = 12
+        King = 13
+        Joker = 14
+    End Enum
+
+    Public Enum Suit As Integer
+        Spades = 0
+        Hearts = 1
+        Diamonds = 2
+        Clubs = 3
+    End Enum
+
+    Public NotInheritable Class [Const]
+        Public Shared ReadOnly MAGENTA_BRUSH As New SolidBrush(Color.Magenta)
+        Public Const APP_NAME As String = "BRARETEC"
+        Public Const MAX_WIN_LIMIT_MULTIPLE As Integer = 10
+        Public Const TOTAL As String = "Total: $"
+    End Class
+
+    ''' <summary>
+    ''' GetObject gives a Bitmap for a .png, the text for a .dat and the stream for a .wav.
+    ''' </summary>
+    Private NotInheritable Class EmbeddedFiles
+        Inherits ResourceManager
+
+        Public Overrides Function GetObject(ByVal name As String, ByVal culture As Globalization.CultureInfo) As Object
+            Dim stream As Stream = GetType(EmbeddedFiles).Assembly.GetManifestResourceStream(name)
+
+            If stream Is Nothing Then
+                Throw New MissingManifestResourceException(name)
+            End If
+
+            Select Case Path.GetExtension(name).ToLowerInvariant()
+                Case ".png"
+                    Return New Bitmap(stream)
+                Case ".dat"
+                    Using reader As New StreamReader(stream)
+                        Return reader.ReadToEnd()
+                    End Using
+                Case Else
+                    Return stream
+            End Select
+        End Function
+
+        Public Overrides Function GetObject(ByVal name As String) As Object
+            Return GetObject(name, Nothing)
+        End Function
+    End Class
+
+End Module

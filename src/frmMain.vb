@@ -1,0 +1,120 @@
+''' <summary>
+''' The main window. The Games menu opens each game at the limit picked in frmLimits, hosts it
+''' over the whole client area and hands it the player's bank, which comes back when the game is
+''' closed or replaced. Keys go to the game's ShortCutKey.
+''' </summary>
+Public Class frmMain
+    Inherits Form
+
+    Private Const START_BANK As Double = 10000
+
+    Private m_bank As Double = START_BANK
+    Private m_game As Casino.Game
+    Private m_mnuGames As New MenuItem("Games")
+
+    Public Sub New()
+        Me.Text = [Const].APP_NAME
+        Me.FormBorderStyle = FormBorderStyle.FixedSingle
+        Me.MaximizeBox = False
+        Me.KeyPreview = True
+        Me.ClientSize = New Size(240, 268)
+        Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
+    End Sub
+
+#Region " Games "
+    ''' <summary>
+    ''' The game on the table, or Nothing.
+    ''' </summary>
+    Friend ReadOnly Property Game() As Casino.Game
+        Get
+            Return m_game
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The player's bank: the open game's, or what the last one handed back.
+    ''' </summary>
+    Public ReadOnly Property Bank() As Double
+        Get
+            If m_game IsNot Nothing Then
+                Return m_game.Bank
+            End If
+            Return m_bank
+        End Get
+    End Property
+
+    Private Sub mnuGame_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim name As String = CType(sender, MenuItem).Text
+
+        Using limits As New frmLimits(frmLimits.LimitsType.Table)
+            If limits.ShowDialog(Me) = DialogResult.OK Then
+                OpenGame(name, limits.Limit)
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Opens the game the menu names at the limit picked.
+    ''' </summary>
+    Friend Function OpenGame(ByVal name As String, ByVal limit As Integer) As Casino.Game
+        Dim game As Casino.Game = Nothing
+
+        Select Case name
+        End Select
+
+        HostGame(game)
+        Return game
+    End Function
+
+    ''' <summary>
+    ''' Replaces the open game with this one and hands it the bank.
+    ''' </summary>
+    Friend Sub HostGame(ByVal game As Casino.Game)
+        CloseGame()
+
+        m_game = game
+        game.Bank = m_bank
+        game.Location = Point.Empty
+        game.Parent = Me
+        Me.Text = game.Text
+        game.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Asks the game's worker to stop, waits for it, takes the bank back and disposes the game.
+    ''' </summary>
+    Friend Sub CloseGame()
+        If m_game Is Nothing Then
+            Return
+        End If
+
+        m_game.ThreadCloseRequested = True
+        While m_game.ThreadRunning OrElse (m_game.Thread IsNot Nothing AndAlso m_game.Thread.IsAlive)
+            ' The worker may be waiting for this thread through ControlInvoker.
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+
+        m_bank = m_game.Bank
+        m_game.Dispose()
+        m_game = Nothing
+        Me.Text = [Const].APP_NAME
+    End Sub
+#End Region
+
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        If m_game IsNot Nothing Then
+            m_game.ShortCutKey(e.KeyCode)
+        End If
+        MyBase.OnKeyDown(e)
+    End Sub
+
+    Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
+        CloseGame()
+        MyBase.OnFormClosing(e)
+    End Sub
+
+    Private Sub mnuExit_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+End Class

@@ -19,6 +19,10 @@ Public Class frmMain
         Me.KeyPreview = True
         Me.ClientSize = New Size(240, 268)
         Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
+
+        For Each name As String In New String() {"Baccarat", "Caribbean Poker", "Casino War", "Pai Gow Poker"}
+            m_mnuGames.MenuItems.Add(name, AddressOf mnuGame_Click)
+        Next
     End Sub
 
 #Region " Games "
@@ -60,6 +64,14 @@ Public Class frmMain
         Dim game As Casino.Game = Nothing
 
         Select Case name
+            Case "Baccarat"
+                game = New Casino.CardGame.Baccarat(limit)
+            Case "Caribbean Poker"
+                game = New Casino.CardGame.CaribbeanPoker(limit)
+            Case "Casino War"
+                game = New Casino.CardGame.CasinoWar(limit)
+            Case "Pai Gow Poker"
+                game = New Casino.CardGame.PaiGowPoker(limit)
         End Select
 
         HostGame(game)

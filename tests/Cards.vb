@@ -3,22 +3,7 @@ Imports BRARETEC.Casino.Cards
 Public Class CardsTests
 
     Private Shared Function Hand(ByVal ParamArray cards() As String) As Poker
-        ' "AS" is the ace of spades, "10H" the ten of hearts.
-        Dim dealt(cards.Length - 1) As Deck.Card
-        For i As Integer = 0 To cards.Length - 1
-            Dim face As String = cards(i).Substring(0, cards(i).Length - 1)
-            Dim value As FaceValue
-            Select Case face
-                Case "A" : value = FaceValue.Ace
-                Case "J" : value = FaceValue.Jack
-                Case "Q" : value = FaceValue.Queen
-                Case "K" : value = FaceValue.King
-                Case Else : value = CType(Integer.Parse(face), FaceValue)
-            End Select
-            Dim suit As Suit = CType("SHDC".IndexOf(cards(i).Chars(cards(i).Length - 1)), Suit)
-            dealt(i) = New Deck.Card(suit, value)
-        Next
-        Return New Poker(dealt, False)
+        Return New Poker(cards.Select(Function(name) Card(name)).ToArray(), False)
     End Function
 
     <Fact>

@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports BRARETEC.Casino
+Imports BRARETEC.Casino.Cards
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -14,6 +15,85 @@ Friend Module Foundation
     Public Sub Tap(ByVal button As Control)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(button, New Object() {EventArgs.Empty})
     End Sub
+
+    ''' <summary>
+    ''' A press and release at (x, y), through the messages the pointer sends.
+    ''' </summary>
+    Public Sub Press(ByVal game As Game, ByVal x As Integer, ByVal y As Integer, Optional ByVal right As Boolean = False)
+        Dim wndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim point As New IntPtr((y << 16) Or x)
+        Dim down As Integer = If(right, &H204, &H201)
+        Dim button As New IntPtr(If(right, 2, 1))
+        wndProc.Invoke(game, New Object() {Message.Create(game.Handle, down, button, point)})
+        wndProc.Invoke(game, New Object() {Message.Create(game.Handle, down + 1, IntPtr.Zero, point)})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Lets the game's workers run to the end, answering their calls to the window's thread.
+    ''' </summary>
+    Public Sub Settle(ByVal game As Game)
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(60)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(5)
+        Loop Until (Not game.ThreadRunning AndAlso (game.Thread Is Nothing OrElse Not game.Thread.IsAlive)) OrElse DateTime.Now > deadline
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' A card by name: "AS" is the ace of spades, "10H" the ten of hearts, "JK" the joker.
+    ''' </summary>
+    Public Function Card(ByVal name As String) As Deck.Card
+        If name = "JK" Then
+            Return Deck.JokerCard
+        End If
+        Dim face As String = name.Substring(0, name.Length - 1)
+        Dim value As FaceValue = CType(Array.IndexOf(New String() {"", "A", "2", "3", "4", "5", "6", "7", "8", "9", "10", "J", "Q", "K"}, face), FaceValue)
+        Return New Deck.Card(CType("SHDC".IndexOf(name.Chars(name.Length - 1)), Suit), value)
+    End Function
+
+    ''' <summary>
+    ''' Puts these cards on top of the game's shoe, in this order.
+    ''' </summary>
+    Public Sub Stack(ByVal game As Game, ByVal ParamArray cards() As String)
+        Dim shoe As Deck = CType(Member(game, "Deck"), Deck)
+        Dim order As New Queue()
+        For Each name As String In cards
+            order.Enqueue(Card(name))
+        Next
+        For Each rest As Deck.Card In shoe.RemainingCardsArray()
+            order.Enqueue(rest)
+        Next
+        GetType(Deck).GetField("cardQueue", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(shoe, order)
+    End Sub
+
+    ''' <summary>
+    ''' A field or property that the game keeps to itself or to its kind.
+    ''' </summary>
+    Public Function Member(ByVal owner As Object, ByVal name As String) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim type As Type = owner.GetType()
+        While type IsNot Nothing
+            Dim field As FieldInfo = type.GetField(name, flags Or BindingFlags.DeclaredOnly)
+            If field IsNot Nothing Then
+                Return field.GetValue(owner)
+            End If
+            Dim prop As PropertyInfo = type.GetProperty(name, flags Or BindingFlags.DeclaredOnly)
+            If prop IsNot Nothing Then
+                Return prop.GetValue(owner, Nothing)
+            End If
+            type = type.BaseType
+        End While
+        Throw New MissingMemberException(owner.GetType().Name, name)
+    End Function
+
+    ''' <summary>
+    ''' The message lines under the table, as one text.
+    ''' </summary>
+    Public Function Info(ByVal game As Game) As String
+        Return String.Join(" / ", CType(Member(game, "m_info"), String()))
+    End Function
 
     ''' <summary>
     ''' A main window on screen, with no game open yet.

@@ -46,6 +46,13 @@ Namespace Casino
 
 #Region " Constructor "
         ''' <summary>
+        ''' A game that names no layers, as the poker machines of VideoPoker, gets two.
+        ''' </summary>
+        Protected Sub New()
+            Me.New(2)
+        End Sub
+
+        ''' <summary>
         ''' Makes layer 0 and layers 1 to layers; the top layer is layers.
         ''' </summary>
         Public Sub New(ByVal layers As Integer)

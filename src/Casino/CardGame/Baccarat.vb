@@ -93,12 +93,12 @@ Public NotInheritable Class Baccarat
 			End Get
 		End Property
 
-		Private _label As crdText
-		Public Property Label() As crdText
+		Private _label As ClickableLabel
+		Public Property Label() As ClickableLabel
 			Get
 				Return _label
 			End Get
-			Set(ByVal value As crdText)
+			Set(ByVal value As ClickableLabel)
 				_label = value
 			End Set
 		End Property
@@ -127,7 +127,7 @@ Public NotInheritable Class Baccarat
 	''' Slot 0 sits on the player side and slot 1 on the banker side. Frame 1 marks the winner, 2
 	''' the loser and 0 a tie.
 	''' </summary>
-	Private _labelResult() As cgmnLabel = New cgmnLabel(1) {}
+	Private _labelResult() As Sprite = New Sprite(1) {}
 	Private _c As ControlInvoker = New ControlInvoker(Me)
 
 	Public Sub New(ByVal limits As Integer)
@@ -158,7 +158,7 @@ Public NotInheritable Class Baccarat
 		_hand(0).Layers(1, 1, 1)
 		With _hand(0)
 			.CardLocationsBig = CType(points.Clone, Point())
-			.Label = New crdText(BMPDigits, 1, Me, New Point(.Location.X - 8, .Location.Y + Card.Height(Card.Big) - 7), _
+			.Label = New ClickableLabel(BMPDigits, 1, Me, New Point(.Location.X - 8, .Location.Y + DrawCard.Height(Card.Big) - 7), _
 			 7, TOTAL_CHARS, TOTAL_CHARS_WIDTH)
 			.Label.Visible = False
 		End With
@@ -168,7 +168,7 @@ Public NotInheritable Class Baccarat
 			.Layers(1, 1, 1)
 			.CardLocationsBig = points
 			.BetRegion = New Rectangle(100, 160, 40, 54)
-			.Label = New crdText(BMPDigits, 1, Me, New Point(.Location.X - 8, .Location.Y + Card.Height(Card.Big) - 7), _
+			.Label = New ClickableLabel(BMPDigits, 1, Me, New Point(.Location.X - 8, .Location.Y + DrawCard.Height(Card.Big) - 7), _
 			 7, TOTAL_CHARS, TOTAL_CHARS_WIDTH)
 			.Label.Visible = False
 			.Text = New String() {"Player win", "Odds 1:1"}
@@ -192,10 +192,10 @@ Public NotInheritable Class Baccarat
 
 		' Results
 
-		_labelResult(0) = New cgmnLabel(CType(RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap), 3, 1, Me)
+		_labelResult(0) = New Sprite(CType(RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap), 3, 1, Me)
 		_labelResult(0).Location = New Point(59, 45)
 		_labelResult(0).Visible = False
-		_labelResult(1) = New cgmnLabel(CType(RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap), 3, 1, Me)
+		_labelResult(1) = New Sprite(CType(RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap), 3, 1, Me)
 		_labelResult(1).Location = New Point(130, 45)
 		_labelResult(1).Visible = False
 
@@ -440,7 +440,7 @@ Public NotInheritable Class Baccarat
 							SoundPlayChip()
 							If h.Bet = 0 Then
 								' this is our first bet on this hand, so add a chip and set the chip's location
-								h.Chips(0) = New cgmnLabel(Chip(), 4, 1, Me)
+								h.Chips(0) = New Sprite(Chip(), 4, 1, Me)
 								h.Chips(0).Location = h.ChipsLocation(0)
 							Else
 								h.Chips(0).Index = (h.Chips(0).Index + 1) Mod 2
@@ -537,7 +537,7 @@ Public NotInheritable Class Baccarat
 			' restored. Any other bet is skipped.
 			If MyBase.Bank - total >= bet Then
 				_hand(i).Bet = bet
-				_hand(i).Chips(0) = New cgmnLabel(Chip(), 4, 1, Me)
+				_hand(i).Chips(0) = New Sprite(Chip(), 4, 1, Me)
 				_hand(i).Chips(0).Location = _hand(i).ChipsLocation(0)
 				total += bet
 			End If
@@ -659,7 +659,7 @@ Public NotInheritable Class Baccarat
 
 		' A natural 8 or 9 on either side stops all drawing.
 		If _hand(HAND_BANKER).TotalPoint >= 8 _
-		OrElse _hand(HAND_PLAYER).TotalPoint >= 8 Then
+		OrElse (_hand(HAND_PLAYER).TotalCards = 2 AndAlso _hand(HAND_PLAYER).TotalPoint >= 8) Then
 			' banker can no longer draw another card
 			threadResults(Nothing)
 
@@ -747,7 +747,7 @@ Public NotInheritable Class Baccarat
 
 			If _hand(HAND_PLAYER).Bet > 0 Then
 				win = _hand(HAND_PLAYER).Bet	' winnings
-				MyBase.BankRoll = MyBase.BankRoll + _hand(HAND_PLAYER).Bet	' return bet
+				MyBase.Bank = MyBase.Bank + _hand(HAND_PLAYER).Bet	' return bet
 			End If
 			player(0) = 1
 
@@ -763,7 +763,7 @@ Public NotInheritable Class Baccarat
 				' remove 5% commission
 				win = _hand(2).Bet * 0.95	' winnings
 				' return bet
-				MyBase.BankRoll = MyBase.BankRoll + _hand(2).Bet
+				MyBase.Bank = MyBase.Bank + _hand(2).Bet
 			End If
 			player(1) = 1
 		Else
@@ -776,7 +776,7 @@ Public NotInheritable Class Baccarat
 			If _hand(3).Bet > 0 Then
 				' Tie pays 8:1, so a bet of 10 wins 80.
 				win = _hand(3).Bet * 8	' winnings
-				MyBase.BankRoll = MyBase.BankRoll + _hand(3).Bet	' return bet
+				MyBase.Bank = MyBase.Bank + _hand(3).Bet	' return bet
 			End If
 			player(2) = 1
 			' On a tie the player and banker bets are neither won nor lost.

@@ -114,7 +114,7 @@ Namespace Casino.CardGame
                 .BetRegion = New Rectangle(95, 173, 50, 50)
             End With
 
-            Background = CType(Common.RM.GetObject("CaribbeanPokerTable.png"), Bitmap)
+            Background = CType(RM.GetObject("CaribbeanPokerTable.png"), Bitmap)
             Deck = New Cards.Deck(1)
             Deck.Shuffle()
             Draw()
@@ -141,13 +141,13 @@ Namespace Casino.CardGame
                     ' selected.
                     If Hands(_ClickState.Hand).Bet > 0 OrElse Bet > 0 Then
                         If Hands(_ClickState.Hand).Bet > 0 Then
-                            Chip.Index = Hands(_ClickState.Hand).Chip(0).Index
+                            ChipPlaceHolder.Index = Hands(_ClickState.Hand).Chips(0).Index
                         Else
-                            Chip.Index = 0
+                            ChipPlaceHolder.Index = 0
                         End If
 
-                        Chip.Location = Hands(_ClickState.Hand).ChipsLocation(0)
-                        Chip.Visible = True
+                        ChipPlaceHolder.Location = Hands(_ClickState.Hand).ChipsLocation(0)
+                        ChipPlaceHolder.Visible = True
                     End If
 
                     Info(Hands(_ClickState.Hand).Text)
@@ -177,29 +177,29 @@ Namespace Casino.CardGame
             ElseIf _ClickState.WithinBounds Then
                 If Not Hands(_ClickState.Hand).BetRegion.Contains(e.X, e.Y) Then
                     _ClickState.WithinBounds = False
-                    If Chip.Visible Then
-                        Chip.Index = 2
+                    If ChipPlaceHolder.Visible Then
+                        ChipPlaceHolder.Index = 2
                     End If
                 End If
             ElseIf Hands(_ClickState.Hand).BetRegion.Contains(e.X, e.Y) Then
                 _ClickState.WithinBounds = True
-                If Chip.Visible Then
-                    Chip.Index = 2
+                If ChipPlaceHolder.Visible Then
+                    ChipPlaceHolder.Index = 2
                 End If
                 If Hands(_ClickState.Hand).Bet > 0 Then
-                    Chip.Index = Hands(_ClickState.Hand).Chip(0).Index
+                    ChipPlaceHolder.Index = Hands(_ClickState.Hand).Chips(0).Index
                 Else
-                    Chip.Index = 0
+                    ChipPlaceHolder.Index = 0
                 End If
-                Chip.Visible = True
+                ChipPlaceHolder.Visible = True
             End If
         End Sub
 
         Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
             Dim betRemoved As Integer
             If _ClickState.Clicked Then
-                If Chip.Visible Then
-                    Chip.Visible = False
+                If ChipPlaceHolder.Visible Then
+                    ChipPlaceHolder.Visible = False
                 End If
 
                 ' Clicks during a hand only show information. Bets change only in the betting
@@ -236,7 +236,7 @@ Namespace Casino.CardGame
                             ' is visible. Image 2 is used elsewhere for a winning chip.
                             If .Bet > 0 Then
                                 'Change chip values
-                                .Chip(0).Index = (.Chip(0).Index + 1) Mod 2
+                                .Chips(0).Index = (.Chips(0).Index + 1) Mod 2
                             End If
                         End With
                         If BetTotal = 0 Then
@@ -280,11 +280,11 @@ Namespace Casino.CardGame
                                 Else
                                     SoundPlayChip()
                                     If .Bet = 0 Then
-                                        .Chip(0) = New Chip(Me.Chip, 4, 1, Me)
-                                        .Chip(0).Location = .ChipsLocation(0)
+                                        .Chips(0) = New Sprite(Chip(), 4, 1, Me)
+                                        .Chips(0).Location = .ChipsLocation(0)
                                     Else
                                         'Change chip values
-                                        .Chip(0).Index = (.Chip(0).Index + 1) Mod 2
+                                        .Chips(0).Index = (.Chips(0).Index + 1) Mod 2
                                     End If
 
                                     .Bet += _bet
@@ -466,8 +466,8 @@ Namespace Casino.CardGame
                         'Player Win
 
                         win = Hands(1).Bet + (Hands(2).Bet * PayTable(Hands(1).CardsHand.Ranking))
-                        Hands(1).Chip(0).Index = 2
-                        Hands(2).Chip(0).Index = 2
+                        Hands(1).Chips(0).Index = 2
+                        Hands(2).Chips(0).Index = 2
                         returned = Hands(1).Bet + Hands(2).Bet
                         Result = New String() {"Win: $" & win.ToString("N2")}
                         VoicePlay("vYouWin", False)
@@ -492,7 +492,7 @@ Namespace Casino.CardGame
                 'Dealer fold
 
                 win = Hands(1).Bet
-                Hands(1).Chip(0).Index = 2
+                Hands(1).Chips(0).Index = 2
                 returned = Hands(1).Bet + Hands(2).Bet
                 Result = New String() {"Win: $" & win.ToString("N2")}
             End If
@@ -521,8 +521,8 @@ Namespace Casino.CardGame
             If Bank >= betSize Then
                 SoundPlayChip()
 
-                Hands(1).Chip(0) = New Chip(Chip, 4, 1, Me)
-                Hands(1).Chip(0).Location = Hands(1).ChipsLocation(0)
+                Hands(1).Chips(0) = New Sprite(Chip(), 4, 1, Me)
+                Hands(1).Chips(0).Location = Hands(1).ChipsLocation(0)
 
                 Hands(1).Bet = betSize
                 BtnClearBets.Visible = True
@@ -544,8 +544,8 @@ Namespace Casino.CardGame
                 ' not ace then king. This relies on Cards(0) and Cards(1) holding the hand's two
                 ' top cards.
                 If Hands(0).CardsHand.Ranking <= HighCard AndAlso _
-                    Not (Hands(0).CardsHand.Cards(0).FaceValue = Common.FaceValue.Ace AndAlso _
-                    Hands(0).CardsHand.Cards(1).FaceValue = Common.FaceValue.King) Then
+                    Not (Hands(0).CardsHand.Cards(0).FaceValue = FaceValue.Ace AndAlso _
+                    Hands(0).CardsHand.Cards(1).FaceValue = FaceValue.King) Then
 
                     Info("Dealer does not qualify")
                     VoicePlay("vDealerDoesNotQualify", False)
@@ -588,8 +588,8 @@ Namespace Casino.CardGame
             btnPlay.Visible = False
 
             Info("")
-            Hands(2).Chip(0) = New Chip(Chip, 4, 1, Me)
-            Hands(2).Chip(0).Location = Hands(2).ChipsLocation(0)
+            Hands(2).Chips(0) = New Sprite(Chip(), 4, 1, Me)
+            Hands(2).Chips(0).Location = Hands(2).ChipsLocation(0)
             ' The Play bet is fixed at twice the ante and is taken from Bank now. Results adds it
             ' back on a win or tie.
             Hands(2).Bet = Hands(1).Bet * 2

@@ -91,7 +91,7 @@ Namespace Casino.CardGame
             Next
 
             'Get background
-            Me.Background = CType(Resource.RM.GetObject("CasinoWarTable.png"), Bitmap)
+            Me.Background = CType(RM.GetObject("CasinoWarTable.png"), Bitmap)
 
             'Get deck
             Me.Deck = New Deck(mSettings.TotalDecks)
@@ -118,10 +118,10 @@ Namespace Casino.CardGame
                 For ii As Integer = 1 To 3
                     ' ElseIf means a main spot with cards takes precedence over its tie spot for
                     ' the same click.
-                    If Hands(ii).TotalCards > 0 AndAlso Hands(ii).Clicked(e.X, e.Y) Then
+                    If Hands(ii).TotalCards > 0 AndAlso Hands(ii).Contains(e.X, e.Y) Then
                         Me.mClickState.Clicked = True
                         Me.mClickState.Hand = ii
-                    ElseIf Hands(ii + 3).Bet > 0 AndAlso Hands(ii + 3).Clicked(e.X, e.Y) Then
+                    ElseIf Hands(ii + 3).Bet > 0 AndAlso Hands(ii + 3).Contains(e.X, e.Y) Then
                         Me.mClickState.Clicked = True
                         Me.mClickState.Hand = ii + 3
                     End If
@@ -155,12 +155,12 @@ Namespace Casino.CardGame
                 'Initialize cursor
                 If Hands(Me.mClickState.Hand).Bet > 0 OrElse MyBase.Bet > 0 Then
                     If Hands(Me.mClickState.Hand).Bet > 0 Then
-                        Me.ChipCursor.Index = Hands(Me.mClickState.Hand).Chips(0).Index
+                        Me.ChipPlaceHolder.Index = Hands(Me.mClickState.Hand).Chips(0).Index
                     Else
-                        Me.ChipCursor.Index = 0
+                        Me.ChipPlaceHolder.Index = 0
                     End If
-                    Me.ChipCursor.Location = Hands(mClickState.Hand).ChipsLocation(0)
-                    Me.ChipCursor.Visible = True
+                    Me.ChipPlaceHolder.Location = Hands(mClickState.Hand).ChipsLocation(0)
+                    Me.ChipPlaceHolder.Visible = True
                 End If
 
                 'Display the bet
@@ -180,11 +180,11 @@ Namespace Casino.CardGame
                 ' Tracks leaving and re-entering the clicked spot, so the info text only shows
                 ' while the pointer is over it.
                 If Me.mClickState.WithinBounds = True Then
-                    If Hands(mClickState.Hand).Clicked(e.X, e.Y) = False Then
+                    If Hands(mClickState.Hand).Contains(e.X, e.Y) = False Then
                         Me.mClickState.WithinBounds = False
                         Me.Info(String.Empty)
                     End If
-                ElseIf Hands(mClickState.Hand).Clicked(e.X, e.Y) = True Then
+                ElseIf Hands(mClickState.Hand).Contains(e.X, e.Y) = True Then
                     Me.mClickState.WithinBounds = True
                     If Me.BtnNewGame.Visible Then
                         Me.Info(Hands(mClickState.Hand).Result)
@@ -198,18 +198,18 @@ Namespace Casino.CardGame
                 If Me.mClickState.WithinBounds = True Then
                     If Hands(Me.mClickState.Hand).BetRegion.Contains(e.X, e.Y) = False Then
                         Me.mClickState.WithinBounds = False
-                        If Me.ChipCursor.Visible Then Me.ChipCursor.Index = 2
+                        If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Index = 2
                         Me.Info(String.Empty)
                     End If
                 ElseIf Hands(Me.mClickState.Hand).BetRegion.Contains(e.X, e.Y) = True Then
                     Me.mClickState.WithinBounds = True
-                    If Me.ChipCursor.Visible Then Me.ChipCursor.Index = 2
+                    If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Index = 2
                     If Hands(Me.mClickState.Hand).Bet > 0 Then
-                        Me.ChipCursor.Index = Hands(Me.mClickState.Hand).Chips(0).Index
+                        Me.ChipPlaceHolder.Index = Hands(Me.mClickState.Hand).Chips(0).Index
                     Else
-                        Me.ChipCursor.Index = 0
+                        Me.ChipPlaceHolder.Index = 0
                     End If
-                    Me.ChipCursor.Visible = True
+                    Me.ChipPlaceHolder.Visible = True
                     Me.Info(Hands(Me.mClickState.Hand).Text)
                 End If
             End If
@@ -222,7 +222,7 @@ Namespace Casino.CardGame
             If Me.mClickState.Clicked = False Then MyBase.OnClick(e)
 
             'Turn off the cursor if its on
-            If Me.ChipCursor.Visible Then Me.ChipCursor.Visible = False
+            If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Visible = False
 
             If BtnDeal.Visible = False AndAlso BtnRebet.Visible = False Then
 
@@ -313,7 +313,7 @@ Namespace Casino.CardGame
 
                         If currentHand.Bet = 0 Then
                             'Add chip
-                            currentHand.Chips(0) = New CG(Me.Chip(), 4, 1, Me)
+                            currentHand.Chips(0) = New Sprite(Me.Chip(), 4, 1, Me)
                             currentHand.Chips(0).Location = currentHand.ChipsLocation(0)
                         Else
                             currentHand.Chips(0).Index = (currentHand.Chips(0).Index + 1) Mod 2
@@ -588,7 +588,7 @@ Namespace Casino.CardGame
                 ' without its main spot is then rejected by ButtonDeal.
                 If Bank - totalUsed >= amount Then
                     Me.Hands(handIndex).Bet = amount
-                    Me.Hands(handIndex).Chips(0) = New CG(Me.Chip(), 4, 1, Me)
+                    Me.Hands(handIndex).Chips(0) = New Sprite(Me.Chip(), 4, 1, Me)
                     Me.Hands(handIndex).Chips(0).Location = Me.Hands(handIndex).ChipsLocation(0)
                     totalUsed += amount
                 End If
@@ -737,8 +737,9 @@ Namespace Casino.CardGame
             Hands(Me.mHand).State = GameState.War
             ' Going to war doubles the spot's stake, e.g. 10 becomes 20. Play only shows the War
             ' button when Bank covers the current bet.
+            Me.Bank -= Hands(Me.mHand).Bet
             Hands(Me.mHand).Bet += Hands(Me.mHand).Bet
-            Hands(Me.mHand).Chips(1) = New CG(Me.Chip(), 4, 1, Me)
+            Hands(Me.mHand).Chips(1) = New Sprite(Me.Chip(), 4, 1, Me)
             Hands(Me.mHand).Chips(1).Location = New Point(Hands(Me.mHand).Chips(0).Location.X + 16, Hands(Me.mHand).Chips(0).Location.Y)
             ' This reuses the surrender pause thread. After a short delay it hands control to
             ' NextHand on the UI thread, which moves on to the next spot with a bet.
@@ -753,7 +754,7 @@ Namespace Casino.CardGame
         ''' </summary>
         Private Function GetScore(ByVal handIndex As Integer) As Integer
 
-            Dim score As Integer = CInt(Hands(handIndex).Cards(Hands(handIndex).TotalCards - 1).Rank)
+            Dim score As Integer = CInt(Hands(handIndex).Cards(Hands(handIndex).TotalCards - 1).FaceValue)
             If score = 1 Then score = 14
 
             Return score
@@ -815,7 +816,7 @@ Namespace Casino.CardGame
 #Region " Settings "
 
         Public NotInheritable Class Settings
-            Inherits CardGame.Settings
+            Inherits BRARETEC.Casino.CardGame.Settings
             Private mTotalDecks As Integer = 6
             ''' <summary>
             ''' Passed to Shuffle at each new game to decide whether the deck is reshuffled.

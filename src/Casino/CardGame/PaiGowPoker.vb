@@ -14,7 +14,7 @@ Namespace Casino.CardGame
 		''' Highest first, with the ace on top. The joker is not listed, so loops over this order
 		''' never take it out of its queue.
 		''' </summary>
-		Private FaceValueOrder() As Integer = {Kioks.FaceValue.Ace, Kioks.FaceValue.King, Kioks.FaceValue.Queen, Kioks.FaceValue.Jack, Kioks.FaceValue.Ten, Kioks.FaceValue.Nine, Kioks.FaceValue.Eight, Kioks.FaceValue.Seven, Kioks.FaceValue.Six, Kioks.FaceValue.Five, Kioks.FaceValue.Four, Kioks.FaceValue.Three, Kioks.FaceValue.Two}
+		Private FaceValueOrder() As Integer = {FaceValue.Ace, FaceValue.King, FaceValue.Queen, FaceValue.Jack, FaceValue.Ten, FaceValue.Nine, FaceValue.Eight, FaceValue.Seven, FaceValue.Six, FaceValue.Five, FaceValue.Four, FaceValue.Three, FaceValue.Two}
 		Private ctlInvoke As New ControlInvoker(Me)
 
 		Public Sub New(ByVal limits As Integer)
@@ -34,17 +34,17 @@ Namespace Casino.CardGame
 			Me.btnDone = New CGButton(Me, "Done", New Rectangle(162, 222, 38, 20))
 			Me.btnDone.Visible = False
 
-			Me.Background = CType(Kioks.RM.GetObject("PaiGowPokerTable.png"), Bitmap)
+			Me.Background = CType(RM.GetObject("PaiGowPokerTable.png"), Bitmap)
 
 			' Nine layout points. The dealer uses 0–6: the back five, then the front two shifted 8
 			' pixels further right. The player uses 0–6 for the row and 7–8 for the two front
 			' slots.
 			Dim CardPoints(8) As Point
 			For I As Integer = 0 To 4
-				CardPoints(I) = New Point((Cards.Draw.Card.Big.Width + 2) * I, 0)
+				CardPoints(I) = New Point((Me.DrawCard.Width(Cards.Draw.Card.Big) + 2) * I, 0)
 			Next
-			CardPoints(5) = New Point(8 + ((Cards.Draw.Card.Big.Width + 2) * 5), 0)
-			CardPoints(6) = New Point(8 + ((Cards.Draw.Card.Big.Width + 2) * 6), 0)
+			CardPoints(5) = New Point(8 + ((Me.DrawCard.Width(Cards.Draw.Card.Big) + 2) * 5), 0)
+			CardPoints(6) = New Point(8 + ((Me.DrawCard.Width(Cards.Draw.Card.Big) + 2) * 6), 0)
 
 			Me.CardHand(0) = New PaiGowPokerHand(Me, New Point(8, 8), New Point)
 			With Me.CardHand(0)
@@ -53,11 +53,11 @@ Namespace Casino.CardGame
 			End With
 
 			For I As Integer = 0 To 6
-				CardPoints(I) = New Point((Cards.Draw.Card.Big.Width + 4) * I, 0)
+				CardPoints(I) = New Point((Me.DrawCard.Width(Cards.Draw.Card.Big) + 4) * I, 0)
 			Next
 			' The front slots sit 50 pixels above the player's row; CardMove uses them as entries
 			' 7 and 8.
-			CardPoints(7) = New Point(110 - Cards.Draw.Card.Big.Width, -50)
+			CardPoints(7) = New Point(110 - Me.DrawCard.Width(Cards.Draw.Card.Big), -50)
 			CardPoints(8) = New Point(114, -50)
 
 			Me.CardHand(1) = New PaiGowPokerHand(Me, New Point(8, 164), New Point(113, 71))
@@ -68,7 +68,7 @@ Namespace Casino.CardGame
 				.Text = New String() {"Bet", "Odds 1:1, 5% commission"}
 			End With
 
-			Me.ResultsBMP = CType(Kioks.RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap)
+			Me.ResultsBMP = CType(RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap)
 			Me.ResultWinLoseDraw = New Sprite(Me.ResultsBMP, 3, 1, Me)
 			Me.ResultWinLoseDraw.Visible = False
 			Me.ResultWinLoseDraw.Location = New Point(90, 137)
@@ -132,12 +132,12 @@ Namespace Casino.CardGame
 				Else
 					If Me.CardHand(Me.Cursor.Hand).Bet > 0 OrElse Me.Bet > 0 Then
 						If Me.CardHand(Me.Cursor.Hand).Bet > 0 Then
-							Me.ChipHand.Index = Me.CardHand(Me.Cursor.Hand).Chips(0).Index
+							Me.ChipPlaceHolder.Index = Me.CardHand(Me.Cursor.Hand).Chips(0).Index
 						Else
-							Me.ChipHand.Index = 0
+							Me.ChipPlaceHolder.Index = 0
 						End If
-						Me.ChipHand.Location = Me.CardHand(Me.Cursor.Hand).ChipsLocation(0)
-						Me.ChipHand.Visible = True
+						Me.ChipPlaceHolder.Location = Me.CardHand(Me.Cursor.Hand).ChipsLocation(0)
+						Me.ChipPlaceHolder.Visible = True
 					End If
 
 					' Display bet or hand text info.
@@ -156,11 +156,11 @@ Namespace Casino.CardGame
 			End If
 			If Not Me.BtnDeal.Visible AndAlso Not Me.BtnRebet.Visible Then
 				If Me.Cursor.WithinBounds Then
-					If Not Me.CardHand(Me.Cursor.Hand)(e.X, e.Y) Then
+					If Not Me.CardHand(Me.Cursor.Hand).Contains(e.X, e.Y) Then
 						Me.Cursor.WithinBounds = False
 					End If
 				Else
-					If Me.CardHand(Me.Cursor.Hand)(e.X, e.Y) Then
+					If Me.CardHand(Me.Cursor.Hand).Contains(e.X, e.Y) Then
 						Me.Cursor.WithinBounds = True
 						If Me.BtnNewGame.Visible Then
 							Me.Info(Me.CardHand(Me.Cursor.Hand).Result)
@@ -174,19 +174,19 @@ Namespace Casino.CardGame
 				If Me.Cursor.WithinBounds Then
 					If Not Me.CardHand(Me.Cursor.Hand).BetRegion.Contains(e.X, e.Y) Then
 						Me.Cursor.WithinBounds = False
-						If Me.ChipHand.Visible Then Me.ChipHand.Index = 2
+						If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Index = 2
 					End If
 				Else
 					If Me.CardHand(Me.Cursor.Hand).BetRegion.Contains(e.X, e.Y) Then
 						Me.Cursor.WithinBounds = True
 						' Toggle chiphand.
-						If Me.ChipHand.Visible Then Me.ChipHand.Index = 2
+						If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Index = 2
 						If Me.CardHand(Me.Cursor.Hand).Bet > 0 Then
-							Me.ChipHand.Index = Me.CardHand(Me.Cursor.Hand).Chips(0).Index
+							Me.ChipPlaceHolder.Index = Me.CardHand(Me.Cursor.Hand).Chips(0).Index
 						Else
-							Me.ChipHand.Index = 0
+							Me.ChipPlaceHolder.Index = 0
 						End If
-						Me.ChipHand.Visible = True
+						Me.ChipPlaceHolder.Visible = True
 					End If
 				End If
 
@@ -199,7 +199,7 @@ Namespace Casino.CardGame
 			If Not Me.Cursor.Clicked Then
 				Exit Sub
 			End If
-			If Me.ChipHand.Visible Then Me.ChipHand.Visible = False
+			If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Visible = False
 
 			If Not Me.BtnDeal.Visible AndAlso Not Me.BtnRebet.Visible Then
 				If Me.BtnNewGame.Visible Then
@@ -320,10 +320,10 @@ Namespace Casino.CardGame
 				Dim jkCardSlotIndex As Integer = -1 ' Keep track of joker position slot.
 				' A joker in the front hand counts as an ace.
 				For I As Integer = 0 To 1
-					If CardHand(1).FrontCards(I).FaceValue = Kioks.FaceValue.Joker Then
+					If CardHand(1).FrontCards(I).FaceValue = FaceValue.Joker Then
 						' The ace of spades is used for ranking only; the card in Cards is not
 						' changed.
-						CardHand(1).FrontCards(I) = New Cards.Deck.Card(Kioks.Suit.Spades, Kioks.FaceValue.Ace)
+						CardHand(1).FrontCards(I) = New Cards.Deck.Card(Suit.Spades, FaceValue.Ace)
 						jkCardSlotIndex = I
 						Exit For
 					End If
@@ -347,7 +347,7 @@ Namespace Casino.CardGame
 				Dim usingJoker As Boolean = False
 				If jkCardSlotIndex = -1 Then
 					For I As Integer = 0 To 4
-						If CardHand(1).BackCards(I).FaceValue = Kioks.FaceValue.Joker Then jkCardSlotIndex = I : usingJoker = True : Exit For
+						If CardHand(1).BackCards(I).FaceValue = FaceValue.Joker Then jkCardSlotIndex = I : usingJoker = True : Exit For
 					Next
 				End If
 
@@ -358,7 +358,7 @@ Namespace Casino.CardGame
 					CardHand(1).BackCards = hd.Cards
 				Else
 					' Using Joker.
-					Dim jokerSuit As Kioks.Suit
+					Dim jokerSuit As Suit
 					' The joker takes the suit of another back card, so a flush in that suit can
 					' count it.
 					If jkCardSlotIndex = 0 Then
@@ -367,19 +367,19 @@ Namespace Casino.CardGame
 						jokerSuit = CardHand(1).BackCards(0).Suit
 					End If
 					Dim CombinationToMake(4) As Cards.Deck.Card
-					CardHand(1).BackCards(jkCardSlotIndex) = New Cards.Deck.Card(jokerSuit, Kioks.FaceValue.Ace)
+					CardHand(1).BackCards(jkCardSlotIndex) = New Cards.Deck.Card(jokerSuit, FaceValue.Ace)
 					' Reset to HighCard so that the ace try below only counts if it ranks above
 					' that.
 					CardHand(1).BackRanking = Cards.Poker.Rank.HighCard
 					Dim hd As New Cards.Poker(CardHand(1).BackCards, True)
 					CombinationToMake = hd.Cards
-					For FaceValueIncrementer As Kioks.FaceValue = Kioks.FaceValue.Ace To Kioks.FaceValue.King
+					For FaceValueIncrementer As FaceValue = FaceValue.Ace To FaceValue.King
 						' Try the joker as each face value from ace to king.
 						CardHand(1).BackCards(jkCardSlotIndex) = New Cards.Deck.Card(jokerSuit, FaceValueIncrementer)
 						hd = New Cards.Poker(CardHand(1).BackCards, True)
 						' The joker may only stand in as an ace, or to complete a straight or a flush.
 						If hd.Ranking > CardHand(1).BackRanking Then
-							If FaceValueIncrementer = Kioks.FaceValue.Ace OrElse hd.Ranking = Cards.Poker.Rank.RoyalFlush OrElse hd.Ranking = Cards.Poker.Rank.Straight OrElse hd.Ranking = Cards.Poker.Rank.StraightFlush OrElse hd.Ranking = Cards.Poker.Rank.RoyalFlush Then
+							If FaceValueIncrementer = FaceValue.Ace OrElse hd.Ranking = Cards.Poker.Rank.RoyalFlush OrElse hd.Ranking = Cards.Poker.Rank.Straight OrElse hd.Ranking = Cards.Poker.Rank.StraightFlush OrElse hd.Ranking = Cards.Poker.Rank.RoyalFlush Then
 								Me.CardHand(1).BackRanking = hd.Ranking
 								CombinationToMake = hd.Cards
 							End If
@@ -715,7 +715,7 @@ Namespace Casino.CardGame
 
 			' Queues are indexed by face value: aces at 1, kings at 13, the joker at 14.
 			Dim totalFaceValues(14) As Queue
-			For LoopCnt As Kioks.FaceValue = Kioks.FaceValue.Ace To Kioks.FaceValue.Joker
+			For LoopCnt As FaceValue = FaceValue.Ace To FaceValue.Joker
 				totalFaceValues(LoopCnt) = New Queue
 			Next
 
@@ -841,16 +841,16 @@ Namespace Casino.CardGame
 		''' The joker ranks as an ace, and the ace is highest. Returns 1, 0 or -1.
 		''' </summary>
 		Private Function CardCompare(ByVal cd1 As Cards.Deck.Card, ByVal cd2 As Cards.Deck.Card) As Integer
-			Dim fv1 As Kioks.FaceValue = cd1.FaceValue, fv2 As Kioks.FaceValue = cd2.FaceValue
+			Dim fv1 As FaceValue = cd1.FaceValue, fv2 As FaceValue = cd2.FaceValue
 
-			If fv1 = Kioks.FaceValue.Joker Then fv1 = Kioks.FaceValue.Ace
-			If fv2 = Kioks.FaceValue.Joker Then fv2 = Kioks.FaceValue.Ace
+			If fv1 = FaceValue.Joker Then fv1 = FaceValue.Ace
+			If fv2 = FaceValue.Joker Then fv2 = FaceValue.Ace
 
 			If fv1 = fv2 Then
 				Return 0
-			ElseIf fv1 = Kioks.FaceValue.Ace Then
+			ElseIf fv1 = FaceValue.Ace Then
 				Return 1
-			ElseIf fv2 = Kioks.FaceValue.Ace Then
+			ElseIf fv2 = FaceValue.Ace Then
 				Return -1
 			ElseIf fv1 > cd2.FaceValue Then
 				Return 1
@@ -990,12 +990,12 @@ Namespace Casino.CardGame
 						' an ace. Jacks to kings need an ace or the joker. Four aces, or three
 						' aces with the joker, match no case and are split into two pairs.
 						Select Case fourOfaKind(0).FaceValue
-							Case Kioks.FaceValue.Two To Kioks.FaceValue.Six : use = True
-							Case Kioks.FaceValue.Seven, Kioks.FaceValue.Eight, Kioks.FaceValue.Nine, Kioks.FaceValue.Ten
-								If totalCards(0).FaceValue >= Kioks.FaceValue.King OrElse totalCards(0).FaceValue = Kioks.FaceValue.Ace Then use = True
-							Case Kioks.FaceValue.Jack, Kioks.FaceValue.Queen, Kioks.FaceValue.King
-								If totalCards(0).FaceValue = Kioks.FaceValue.Ace OrElse totalCards(0).FaceValue = Kioks.FaceValue.Joker Then use = True
-							Case Kioks.FaceValue.Ace
+							Case FaceValue.Two To FaceValue.Six : use = True
+							Case FaceValue.Seven, FaceValue.Eight, FaceValue.Nine, FaceValue.Ten
+								If totalCards(0).FaceValue >= FaceValue.King OrElse totalCards(0).FaceValue = FaceValue.Ace Then use = True
+							Case FaceValue.Jack, FaceValue.Queen, FaceValue.King
+								If totalCards(0).FaceValue = FaceValue.Ace OrElse totalCards(0).FaceValue = FaceValue.Joker Then use = True
+							Case FaceValue.Ace
 						End Select
 						If use Then
 							fourOfaKind.CopyTo(.BackCards, 0)
@@ -1070,7 +1070,7 @@ Namespace Casino.CardGame
 						Dim rest() As Cards.Deck.Card = IncrementQueueAllCards(totals)
 						' Full house: keep it together only with a pair of twos and ace-king left over.
 						With Me.CardHand(handNo)
-							If twoPair(0)(0).FaceValue = Kioks.FaceValue.Two AndAlso (rest(0).FaceValue = Kioks.FaceValue.Ace OrElse rest(0).FaceValue = Kioks.FaceValue.Joker) AndAlso rest(1).FaceValue = Kioks.FaceValue.King Then
+							If twoPair(0)(0).FaceValue = FaceValue.Two AndAlso (rest(0).FaceValue = FaceValue.Ace OrElse rest(0).FaceValue = FaceValue.Joker) AndAlso rest(1).FaceValue = FaceValue.King Then
 								rest.CopyTo(.FrontCards, 0)
 								threeOfaKind.CopyTo(.BackCards, 0)
 								Array.Copy(twoPair(0), 0, .BackCards, 3, 2)
@@ -1092,7 +1092,7 @@ Namespace Casino.CardGame
 					With Me.CardHand(handNo)
 						' Index 1 is checked because, when the joker makes up the three aces, the
 						' joker sits at index 0.
-						If threeOfaKind(1).FaceValue <> Kioks.FaceValue.Ace Then
+						If threeOfaKind(1).FaceValue <> FaceValue.Ace Then
 							' Keep the three of a kind in the back.
 							Array.Copy(rest, 0, .FrontCards, 0, 2)
 							threeOfaKind.CopyTo(.BackCards, 0)
@@ -1158,9 +1158,9 @@ Namespace Casino.CardGame
 				' Two pairs: score them as low (1), medium (4) or high (8).
 				For I1 As Integer = 0 To 1
 					Select Case twoCards(I1)(0).FaceValue
-						Case Kioks.FaceValue.Two To Kioks.FaceValue.Six
+						Case FaceValue.Two To FaceValue.Six
 							total1 += 1
-						Case Kioks.FaceValue.Seven To Kioks.FaceValue.Ten
+						Case FaceValue.Seven To FaceValue.Ten
 							total1 += 4
 						Case Else
 							total1 += 8
@@ -1172,20 +1172,20 @@ Namespace Casino.CardGame
 
 				' Index 1 is tested because a pair of aces completed by the joker holds the joker
 				' at index 0. A pair of aces is always split.
-				If twoCards(0)(1).FaceValue = Kioks.FaceValue.Ace Then
+				If twoCards(0)(1).FaceValue = FaceValue.Ace Then
 					splitPairs = True
 				Else
 					Select Case total1
 						Case 2, 5 ' Two low pairs, or a low and a medium pair.
 							' Low pairs stay together only with a king, an ace or the joker as the
 							' highest leftover, rest(0).
-							If rest(0).FaceValue <> Kioks.FaceValue.Ace AndAlso rest(0).FaceValue < Kioks.FaceValue.King Then
+							If rest(0).FaceValue <> FaceValue.Ace AndAlso rest(0).FaceValue < FaceValue.King Then
 								splitPairs = True
 							End If
 						Case 8, 9 ' Two medium pairs, or a low and a high pair.
 							' These pairs stay together only with an ace or the joker as a
 							' leftover.
-							If rest(0).FaceValue <> Kioks.FaceValue.Ace AndAlso rest(0).FaceValue <> Kioks.FaceValue.Joker Then
+							If rest(0).FaceValue <> FaceValue.Ace AndAlso rest(0).FaceValue <> FaceValue.Joker Then
 								splitPairs = True
 							End If
 						Case 12, 16 ' A medium and a high pair, or two high pairs.
@@ -1303,7 +1303,7 @@ Namespace Casino.CardGame
 					' Decide which face value the joker takes.
 					run = 0
 					jokerCard = CType(totalFaceValues(14).Dequeue, Cards.Deck.Card)
-					jokerFace = New Cards.Deck.Card(Kioks.Suit.Spades, Kioks.FaceValue.Ace)
+					jokerFace = New Cards.Deck.Card(Suit.Spades, FaceValue.Ace)
 					run = 1
 					' Prefers the joker as an ace. An ace is assumed both on top and at the
 					' bottom; if that gives a run of five, the ace completes it. Otherwise the
@@ -1319,10 +1319,10 @@ Namespace Casino.CardGame
 						End If
 					Next
 					If run < 5 Then
-						jokerFace = New Cards.Deck.Card(Kioks.Suit.Spades, DirectCast([Enum].ToObject(GetType(Kioks.FaceValue), jokerGap), Kioks.FaceValue))
+						jokerFace = New Cards.Deck.Card(Suit.Spades, DirectCast([Enum].ToObject(GetType(FaceValue), jokerGap), FaceValue))
 						Me.CardHand(handNo).JokerCardFace = jokerFace
 					Else
-						Me.CardHand(handNo).JokerCardFace = New Cards.Deck.Card(Kioks.Suit.Spades, Kioks.FaceValue.Ace)
+						Me.CardHand(handNo).JokerCardFace = New Cards.Deck.Card(Suit.Spades, FaceValue.Ace)
 					End If
 					' The substitute spade card goes into the queue for its face value, so the
 					' later scans treat it as a real card. The joker itself is kept aside in
@@ -1392,10 +1392,10 @@ Namespace Casino.CardGame
 					' ace at either end is preferred for the front.
 					Case 6
 						highCard = Me.IncrementQueueAllCards(totalFaceValues)(0)
-						If CType(straightCards(0), Cards.Deck.Card).FaceValue = Kioks.FaceValue.Ace Then
+						If CType(straightCards(0), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
 							Me.CardHand(handNo).FrontCards(0) = CType(straightCards(0), Cards.Deck.Card)
 							Me.CardHand(handNo).FrontCards(1) = highCard
-						ElseIf CType(straightCards(5), Cards.Deck.Card).FaceValue = Kioks.FaceValue.Ace Then
+						ElseIf CType(straightCards(5), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
 							Me.CardHand(handNo).FrontCards(0) = CType(straightCards(5), Cards.Deck.Card)
 							Me.CardHand(handNo).FrontCards(1) = highCard
 						ElseIf CardCompare(highCard, CType(straightCards(0), Cards.Deck.Card)) = 1 Then
@@ -1407,10 +1407,10 @@ Namespace Casino.CardGame
 						End If
 						straightCards.CopyTo(1, Me.CardHand(handNo).BackCards, 0, 5)
 					Case 7
-						If CType(straightCards(0), Cards.Deck.Card).FaceValue = Kioks.FaceValue.Ace Then
+						If CType(straightCards(0), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
 							straightCards.CopyTo(0, Me.CardHand(handNo).FrontCards, 0, 2)
 							straightCards.CopyTo(1, Me.CardHand(handNo).BackCards, 0, 5)
-						ElseIf CType(straightCards(6), Cards.Deck.Card).FaceValue = Kioks.FaceValue.Ace Then
+						ElseIf CType(straightCards(6), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
 							straightCards.CopyTo(6, Me.CardHand(handNo).FrontCards, 0, 1)
 							straightCards.CopyTo(0, Me.CardHand(handNo).BackCards, 1, 1)
 						Else
@@ -1456,7 +1456,7 @@ Namespace Casino.CardGame
 		Private Function hIsFlush(ByVal totals() As Queue, ByVal handNo As Integer) As Boolean
 			Dim hd As Cards.Deck.Card
 			Dim suitFound As Boolean = False
-			Dim bestSuit As Kioks.Suit
+			Dim bestSuit As Suit
 			Dim suitRef() As ArrayList
 			Dim totals_1() As Queue = Me.CopyTotalFaceValues(totals)
 			suitRef = New ArrayList(3) {}
@@ -1472,7 +1472,7 @@ Namespace Casino.CardGame
 				End While
 			Next
 
-			For bestSuit = Kioks.Suit.Spades To Kioks.Suit.Hearts
+			For bestSuit = Suit.Spades To Suit.Clubs
 				' A suit qualifies with five cards, or with four when the joker is there to
 				' complete it.
 				If (suitRef(bestSuit).Count = 4 AndAlso totals_1(14).Count = 1) OrElse suitRef(bestSuit).Count >= 5 Then
@@ -1488,7 +1488,7 @@ Namespace Casino.CardGame
 					' Try the joker as each face value missing from the suit, then as an ace of another suit.
 					Dim valuesOrder As New ArrayList
 					For I As Integer = 0 To (Me.FaceValueOrder.Length - 1)
-						valuesOrder.Add(DirectCast([Enum].ToObject(GetType(Kioks.FaceValue), Me.FaceValueOrder(I)), Kioks.FaceValue))
+						valuesOrder.Add(DirectCast([Enum].ToObject(GetType(FaceValue), Me.FaceValueOrder(I)), FaceValue))
 					Next
 					For I As Integer = 0 To (suitRef(bestSuit).Count - 1)
 						valuesOrder.Remove(CType(suitRef(bestSuit)(I), Cards.Deck.Card).FaceValue)
@@ -1498,9 +1498,9 @@ Namespace Casino.CardGame
 					totals_1 = Nothing
 					totals_1 = Me.CopyTotalFaceValues(totals)
 					Dim jokerCard As Cards.Deck.Card = CType(totals_1(14).Dequeue, Cards.Deck.Card)
-					Dim jokerSuit As Kioks.Suit = bestSuit
+					Dim jokerSuit As Suit = bestSuit
 					' The first candidate sets the baseline that the loop below must beat.
-					Dim newCard As Cards.Deck.Card = New Cards.Deck.Card(jokerSuit, DirectCast([Enum].ToObject(GetType(Kioks.FaceValue), valuesOrder(0)), Kioks.FaceValue))
+					Dim newCard As Cards.Deck.Card = New Cards.Deck.Card(jokerSuit, DirectCast([Enum].ToObject(GetType(FaceValue), valuesOrder(0)), FaceValue))
 					totals_1(newCard.FaceValue).Enqueue(newCard)
 					Me.PlaceFlush(totals_1, handNo)
 					Dim bestJoker As Cards.Deck.Card = newCard
@@ -1523,16 +1523,16 @@ Namespace Casino.CardGame
 							' the ace option is not tried.
 							If suitRef(bestSuit).Count = 4 Then Exit Do
 							' Use the joker as the ace of an empty suit.
-							For jokerSuit = Kioks.Suit.Spades To Kioks.Suit.Hearts
+							For jokerSuit = Suit.Spades To Suit.Clubs
 								If jokerSuit <> bestSuit AndAlso suitRef(jokerSuit).Count = 0 Then
 									Exit For
 								End If
 							Next
-							newCard = New Cards.Deck.Card(jokerSuit, Kioks.FaceValue.Ace)
+							newCard = New Cards.Deck.Card(jokerSuit, FaceValue.Ace)
 							totals_1(1).Enqueue(newCard)
 						Else
-							newCard = New Cards.Deck.Card(jokerSuit, DirectCast([Enum].ToObject(GetType(Kioks.FaceValue), DirectCast(valuesOrder(valueNo), Integer)), Kioks.FaceValue))
-							totals_1(DirectCast(valuesOrder(valueNo), Kioks.FaceValue)).Enqueue(newCard)
+							newCard = New Cards.Deck.Card(jokerSuit, DirectCast([Enum].ToObject(GetType(FaceValue), DirectCast(valuesOrder(valueNo), Integer)), FaceValue))
+							totals_1(DirectCast(valuesOrder(valueNo), FaceValue)).Enqueue(newCard)
 						End If
 
 						Me.PlaceFlush(totals_1, handNo)
@@ -1621,7 +1621,7 @@ Namespace Casino.CardGame
 		Private Function PlaceFlush(ByVal totals() As Queue, ByVal handNo As Integer) As Boolean
 			Dim hd As Cards.Deck.Card
 			Dim suitFound As Boolean
-			Dim bestSuit As Kioks.Suit
+			Dim bestSuit As Suit
 			Dim rest() As Cards.Deck.Card
 			Dim totals_1() As Queue = Me.CopyTotalFaceValues(totals)
 			Dim pairCards() As Cards.Deck.Card = New Cards.Deck.Card(1) {}
@@ -1639,7 +1639,7 @@ Namespace Casino.CardGame
 						suitRef(hd.Suit).Add(hd)
 					End While
 				Next
-				For bestSuit = Kioks.Suit.Spades To Kioks.Suit.Hearts
+				For bestSuit = Suit.Spades To Suit.Clubs
 					If suitRef(bestSuit).Count = 5 Then
 						suitFound = True
 						Exit For
@@ -1671,14 +1671,14 @@ Namespace Casino.CardGame
 					suitRef(hd.Suit).Add(hd)
 				End While
 			Next
-			For bestSuit = Kioks.Suit.Spades To Kioks.Suit.Hearts
+			For bestSuit = Suit.Spades To Suit.Clubs
 				If suitRef(bestSuit).Count >= 5 Then
 					suitFound = True
 					Exit For
 				End If
 			Next
 			' Cards of the other suits go back to the queues.
-			For otherSuit As Kioks.Suit = Kioks.Suit.Spades To Kioks.Suit.Hearts
+			For otherSuit As Suit = Suit.Spades To Suit.Clubs
 				If otherSuit <> bestSuit Then
 					For Each card As Cards.Deck.Card In suitRef(otherSuit)
 						totals_1(card.FaceValue).Enqueue(card)

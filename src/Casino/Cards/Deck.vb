@@ -4,9 +4,9 @@ Namespace Casino.Cards
 
     Public NotInheritable Class Deck
         ''' <summary>
-        ''' Card is a structure, so Nothing here is a default card.
+        ''' The joker: face value Joker, kept with the spades on the big card sheet.
         ''' </summary>
-        Public Shared JokerCard As Card = Nothing
+        Public Shared JokerCard As Card = New Card(Suit.Spades, FaceValue.Joker)
 
         'Constructors
         Public Sub New(ByVal decks As Integer)

@@ -34,7 +34,7 @@ Namespace Casino.VideoPoker
                 Card = New Cards.Deck.Card(Suit.Spades, FaceValue.Ace)
                 ' Slots sit one big-card width plus spacing apart. With width 40 and spacing 5,
                 ' slot 2 starts 90 px right of location.
-                Card.Location = New Rectangle(m_location.X + (Card_Index * (m_drawCard.Width(Casino.Cards.Draw.Card.Big) + m_spacing)), m_location.Y, m_drawCard.Width(Casino.Cards.Draw.Card.Big), m_drawCard.Height(Casino.Cards.Draw.Card.Big))
+                Card.Bounds = New Rectangle(m_location.X + (Card_Index * (m_drawCard.Width(Casino.Cards.Draw.Card.Big) + m_spacing)), m_location.Y, m_drawCard.Width(Casino.Cards.Draw.Card.Big), m_drawCard.Height(Casino.Cards.Draw.Card.Big))
                 m_cards(Card_Index) = Card
 
                 ' Draw
@@ -79,7 +79,7 @@ Namespace Casino.VideoPoker
             ' Each call consumes one card from the deck.
             Dim c As Cards.Deck.Card = m_deck.Deal()
 
-            c.Location = New Rectangle(m_cards(index).Location.X, m_cards(index).Location.Y, m_cards(index).Location.Width, m_cards(index).Location.Height)
+            c.Bounds = New Rectangle(m_cards(index).Location.X, m_cards(index).Location.Y, m_cards(index).Bounds.Width, m_cards(index).Bounds.Height)
 
             m_cards(index) = c
 

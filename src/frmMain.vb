@@ -20,7 +20,7 @@ Public Class frmMain
         Me.ClientSize = New Size(240, 268)
         Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
 
-        For Each name As String In New String() {"Baccarat", "Caribbean Poker", "Casino War", "Pai Gow Poker"}
+        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker"}
             m_mnuGames.MenuItems.Add(name, AddressOf mnuGame_Click)
         Next
     End Sub
@@ -66,6 +66,10 @@ Public Class frmMain
         Select Case name
             Case "Baccarat"
                 game = New Casino.CardGame.Baccarat(limit)
+            Case "Blackjack"
+                game = New Casino.CardGame.Blackjack(limit)
+            Case "6:5 Blackjack"
+                game = New Casino.CardGame._65Blackjack(limit)
             Case "Caribbean Poker"
                 game = New Casino.CardGame.CaribbeanPoker(limit)
             Case "Casino War"

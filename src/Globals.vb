@@ -49,6 +49,23 @@ Friend Module Globals
         Public Const APP_NAME As String = "BRARETEC"
         Public Const MAX_WIN_LIMIT_MULTIPLE As Integer = 10
         Public Const TOTAL As String = "Total: $"
+
+        ''' <summary>
+        ''' Each wheel's numbers and the angle of their pockets on the first frame of the wheel
+        ''' strip, the pockets lying evenly round it in wheel order from the zero.
+        ''' </summary>
+        Public NotInheritable Class Roulette
+            Public Shared ReadOnly ROULETTE_AMERICAN As Hashtable = PocketAngles(Casino.Roulette.Roulette.Numbers(Casino.TableGame.Roulette.Type.American), 275)
+            Public Shared ReadOnly ROULETTE_EUROPEAN As Hashtable = PocketAngles(Casino.Roulette.Roulette.Numbers(Casino.TableGame.Roulette.Type.European), 95)
+
+            Private Shared Function PocketAngles(ByVal numbers() As Integer, ByVal zeroAngle As Integer) As Hashtable
+                Dim angles As New Hashtable
+                For pocket As Integer = 0 To numbers.Length - 1
+                    angles(numbers(pocket)) = (zeroAngle + pocket * 360 \ numbers.Length) Mod 360
+                Next
+                Return angles
+            End Function
+        End Class
     End Class
 
     ''' <summary>

@@ -20,7 +20,7 @@ Public Class frmMain
         Me.ClientSize = New Size(240, 268)
         Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
 
-        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker"}
+        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker", "American Roulette", "European Roulette"}
             m_mnuGames.MenuItems.Add(name, AddressOf mnuGame_Click)
         Next
     End Sub
@@ -76,6 +76,10 @@ Public Class frmMain
                 game = New Casino.CardGame.CasinoWar(limit)
             Case "Pai Gow Poker"
                 game = New Casino.CardGame.PaiGowPoker(limit)
+            Case "American Roulette"
+                game = New Casino.TableGame.Roulette(CByte(limit), Casino.TableGame.Roulette.Type.American)
+            Case "European Roulette"
+                game = New Casino.TableGame.Roulette(CByte(limit), Casino.TableGame.Roulette.Type.European)
         End Select
 
         HostGame(game)

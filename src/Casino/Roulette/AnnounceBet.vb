@@ -211,20 +211,20 @@ Friend NotInheritable Class AnnounceBet
 
         ' Disabling the dialog stops further input, and m_result records which button was pressed.
         Me.Enabled = False
-        Me.m_result = DialogResult.OK
+        Me.CurrentOutcome = DialogResult.OK
 
     End Sub
 
     Private Sub m_btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_btnCancel.Click
 
         Me.Enabled = False
-        Me.m_result = DialogResult.Cancel
+        Me.CurrentOutcome = DialogResult.Cancel
 
     End Sub
 
     Private Sub LoadData()
 
-        Dim data As String = CType(language.RM.GetObject("RouletteAnnounceBet.dat"), String)
+        Dim data As String = CType(RM.GetObject("RouletteAnnounceBet.dat"), String)
         ' Each line must read "title#numbers"; a line without '#', such as an empty trailing line,
         ' leaves combination(1) out of range.
         Dim lines() As String = data.Split(ChrW(&HA))
@@ -274,13 +274,13 @@ Friend NotInheritable Class AnnounceBet
     ''' </summary>
     Private Sub nudBet_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles nudBet.GotFocus
 
-        Me.Parent.NumPad.Enabled = True
+        Me.Parent.InputPanel.Enabled = True
 
     End Sub
 
     Private Sub nudBet_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles nudBet.LostFocus
 
-        Me.Parent.NumPad.Enabled = False
+        Me.Parent.InputPanel.Enabled = False
 
     End Sub
 

@@ -1,6 +1,6 @@
 Namespace Casino.Roulette
     Partial Class AnnounceBetDialog
-        Inherits DialogWindow
+        Inherits CGDialog
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             Dim c As Control

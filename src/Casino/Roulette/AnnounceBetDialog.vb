@@ -263,20 +263,20 @@ Namespace Casino.Roulette
             ' Disabled before the result is set so no further clicks or input reach the dialog
             ' while it closes.
             Me.Enabled = False
-            Me.ChangeDialogResult = DialogResult.OK
+            Me.CurrentOutcome = DialogResult.OK
         End Sub
 
         Private Sub m_btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnCancel.Click
             ' Same as OK: block further input, then report Cancel.
             Me.Enabled = False
-            Me.ChangeDialogResult = DialogResult.Cancel
+            Me.CurrentOutcome = DialogResult.Cancel
         End Sub
         Private _betTotalMax As Integer
         Private arrFieldsBets As New ArrayList
         Private Sub FillBets()
             ' Each resource line has the form "title#numbers". A line without "#" has no parts(1)
             ' and throws, including an empty trailing line.
-            Dim laySplit As String = CType(Resources.RM.GetObject("RouletteAnnounceBet.dat"), String)
+            Dim laySplit As String = CType(RM.GetObject("RouletteAnnounceBet.dat"), String)
             Dim s() As String = laySplit.Split(New Char() {ControlChars.Lf})
             Dim parts(1) As String
             Dim i As Integer

@@ -190,7 +190,7 @@ Namespace Casino.Roulette
             Me.Enabled = False
 
             'Set result to OK.
-            Me.DialogResult = Windows.Forms.DialogResult.OK
+            Me.CurrentOutcome = Windows.Forms.DialogResult.OK
         End Sub
 
         'Cancel button clicked.
@@ -200,7 +200,7 @@ Namespace Casino.Roulette
 
             ' The window is already disabled here, so no further input reaches the dialog once the
             ' result is set.
-            Me.DialogResult = Windows.Forms.DialogResult.Cancel
+            Me.CurrentOutcome = Windows.Forms.DialogResult.Cancel
         End Sub
 
         '# of neighbours.
@@ -248,7 +248,7 @@ Namespace Casino.Roulette
 
         'Track bar value changed
         Private Sub m_tbrNumber_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_tbrNumber.ValueChanged
-            Dim gBoundLines As Graphics = Graphics.FromImage(m_imgBoundLines)
+            Dim gBoundLines As Graphics = Graphics.FromImage(BackBitmap)
 
             'Display the numbers at each of the individual points
             Me.m_resultBox.DisplayNumber(CInt(m_tbrNumber.Value - 1))
@@ -318,16 +318,16 @@ Namespace Casino.Roulette
         'Control receives focus.
         Private Sub nudControl_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles m_nudNeighbours.GotFocus, nudBet.GotFocus
             'Enable the background behind the MasterWindow.
-            Me.Parent.m_pnlBackground.Enabled = True
+            Me.Parent.InputPanel.Enabled = True
         End Sub
 
         'Control loses focus.
         Private Sub nudControl_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles m_nudNeighbours.LostFocus, nudBet.LostFocus
             'Disable the background behind the MasterWindow.
-            If Me.Parent.m_pnlBackground.Enabled = True Then
+            If Me.Parent.InputPanel.Enabled = True Then
                 ' Undoes nudControl_GotFocus, so m_pnlBackground stays enabled only while one of
                 ' the two up-down controls has focus.
-                Me.Parent.m_pnlBackground.Enabled = False
+                Me.Parent.InputPanel.Enabled = False
             End If
         End Sub
 #End Region

@@ -3,7 +3,7 @@ Imports System.Drawing
 
 Namespace Casino.Roulette
     Partial Class NeighbourBetDialog
-        Inherits InputDialog
+        Inherits CGDialog
 
 #Region " Declarations "
 

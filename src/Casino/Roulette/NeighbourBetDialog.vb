@@ -38,6 +38,7 @@ Namespace Casino.Roulette
                     .Parent = Me
                 End With
 
+                Me.m_rsbResult = New RouletteResultBox(TableGame.Roulette.Type.European)
                 With Me.m_tbrNumber
                     .Bounds = New Rectangle(68, 32, 105, 32)
                     .Maximum = 37
@@ -47,7 +48,6 @@ Namespace Casino.Roulette
                     .Parent = Me
                 End With
 
-                Me.m_rsbResult = New RouletteResultBox(TableGame.Roulette.Type.European)
                 With Me.m_rsbResult
                     .Location = New Point(184, 32)
                     .Parent = Me
@@ -166,15 +166,15 @@ Namespace Casino.Roulette
             ' Disables the panel once a result is chosen, so no further input changes the returned
             ' data.
             Me.Enabled = False
-            Me.ChangeDialogResult = Windows.Forms.DialogResult.OK
+            Me.CurrentOutcome = Windows.Forms.DialogResult.OK
         End Sub
         Private Sub btnCANCEL_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnCancel.Click
             Me.Enabled = False
-            Me.ChangeDialogResult = Windows.Forms.DialogResult.Cancel
+            Me.CurrentOutcome = Windows.Forms.DialogResult.Cancel
         End Sub
 
         Private Sub UpdateResult(ByVal sender As Object, ByVal e As EventArgs) Handles m_tbrNumber.ValueChanged
-            Dim g As Graphics = Graphics.FromImage(Me.OffScreenBMP)
+            Dim g As Graphics = Graphics.FromImage(Me.BackBitmap)
 
             Dim num As Int32 = Me.m_tbrNumber.Value - 1
 
@@ -189,12 +189,12 @@ Namespace Casino.Roulette
 
             ' If the number is not found, the label stays empty.
             Me.m_lblNumbers.Text = ""
-            For i As Int32 = 0 To ProxyRoulette.Numbers(TableGame.Roulette.Type.European).Length - 1
+            For i As Int32 = 0 To Roulette.Numbers(TableGame.Roulette.Type.European).Length - 1
 
 
                 ' The trackbar runs 1 to 37 and stands for wheel numbers 0 to 36, so one is
                 ' subtracted before searching the wheel order for the chosen number.
-                If ProxyRoulette.Numbers(TableGame.Roulette.Type.European)(i) = Me.m_tbrNumber.Value - 1 Then
+                If Roulette.Numbers(TableGame.Roulette.Type.European)(i) = Me.m_tbrNumber.Value - 1 Then
 
                     Dim num2 As Int32
                     Dim curentPosition As Integer = i
@@ -208,9 +208,9 @@ Namespace Casino.Roulette
                         ' wraps with Mod 37. Both assume a 37-pocket European wheel.
                         If num2 < 0 Then
                             num2 += 37
-                            Me.m_lblNumbers.Text &= ProxyRoulette.Numbers(TableGame.Roulette.Type.European)(num2) & " "
+                            Me.m_lblNumbers.Text &= Roulette.Numbers(TableGame.Roulette.Type.European)(num2) & " "
                         Else
-                            Me.m_lblNumbers.Text &= ProxyRoulette.Numbers(TableGame.Roulette.Type.European)(num2 Mod 37) & " "
+                            Me.m_lblNumbers.Text &= Roulette.Numbers(TableGame.Roulette.Type.European)(num2 Mod 37) & " "
                         End If
                     Next
 

@@ -1,6 +1,6 @@
 Imports System.Drawing.Drawing2D
 
-Imports BRARETEC.Casino.Const.Roulette
+Imports BRARETEC.Globals.Const.Roulette
 
 Namespace Casino.Roulette
     Friend NotInheritable Class Roulette
@@ -42,8 +42,8 @@ Namespace Casino.Roulette
         Private m_oGame As Game
         Private m_pntCenter As Point
         Private m_imgDefault As Bitmap
-        Private m_whlStopped As ImageStrip
-        Private m_whlControl As ImageStrip
+        Private m_whlStopped As Sprite
+        Private m_whlControl As Sprite
         Private m_blnSpinning As Boolean
         Private m_iDegree As Integer
 
@@ -81,6 +81,17 @@ Namespace Casino.Roulette
                     Me.m_hshWheelNumbers = ROULETTE_EUROPEAN.Clone
 
             End Select
+
+            ' The wheel turns under the ball on its own layer; Location places both.
+            Me.m_whlControl = New Sprite(CType(RM.GetObject("RouletteWheel.png"), Bitmap), 12, 1, oGame)
+            Me.m_whlStopped = New Sprite(CType(RM.GetObject("RouletteBall.png"), Bitmap), 1, 2, oGame)
+            Me.m_sndBallRolling = New SoundEffect("RouletteBall.wav")
+
+            Me.m_tmrWheel = New Timer()
+            Me.m_tmrWheel.Interval = 150
+            Me.m_tmrWheel.Enabled = True
+            Me.m_tmrBall = New Timer()
+            Me.m_tmrBall.Interval = 50
 
         End Sub
 #End Region
@@ -123,11 +134,11 @@ Namespace Casino.Roulette
             End Set
         End Property
 
-        Public Property Wheel() As ImageStrip
+        Public Property Wheel() As Sprite
             Get
                 Return Me.m_whlControl
             End Get
-            Set(ByVal Value As ImageStrip)
+            Set(ByVal Value As Sprite)
                 Me.m_whlControl = Value
             End Set
         End Property

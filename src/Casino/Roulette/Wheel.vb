@@ -52,7 +52,7 @@ Namespace Casino.Roulette
         Private WithEvents m_tmrWheel As Timer
         Private WithEvents m_tmrBall As Timer
 
-        Private m_sndBallRoll As Sound
+        Private m_sndBallRoll As SoundEffect
 
         Private m_ballRolls As Integer
 
@@ -126,7 +126,7 @@ Namespace Casino.Roulette
         Public Sub Roll()
             m_sndBallRoll.Play()
 
-            If BFR <> 268 Then
+            If FeatureBits <> 268 Then
                 RND = New Random(1)
             End If
 

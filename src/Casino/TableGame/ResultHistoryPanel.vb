@@ -4,7 +4,7 @@ Namespace Casino.TableGame
     ''' lines down one line height. The bottom line drops off.
     ''' </summary>
     Friend Class ResultHistoryPanel
-        Inherits GraphicLayer
+        Inherits CGControl
 
         Private m_lineHeight As Integer
         Private m_hasText As Boolean = False
@@ -12,11 +12,11 @@ Namespace Casino.TableGame
         Public Sub New(ByVal parent As Game, ByVal area As Rectangle, ByVal layer As Integer)
             MyBase.New(parent, area, layer)
             Dim bg As New SolidBrush(Color.Black)
-            Graphics().FillRectangle(bg, area)
+            GetGraphics().FillRectangle(bg, area)
             bg.Dispose()
 
             Dim border As New Pen(Color.White)
-            Graphics().DrawRectangle(border, X, Y, Width - 1, Height - 1)
+            GetGraphics().DrawRectangle(border, X, Y, Width - 1, Height - 1)
             border.Dispose()
         End Sub
 
@@ -37,21 +37,21 @@ Namespace Casino.TableGame
 
             Select Case textAlign
                 Case HorizontalAlignment.Left
-                    Graphics().DrawString(text, Me.Font, New SolidBrush(textColor), X + 3, Y + 1)
+                    GetGraphics().DrawString(text, Me.TextFont, New SolidBrush(textColor), X + 3, Y + 1)
                 Case HorizontalAlignment.Center
-                    Graphics().DrawString(text, _
-                                          Me.Font, _
+                    GetGraphics().DrawString(text, _
+                                          Me.TextFont, _
                                           New SolidBrush(textColor), _
-                                          X + (Width - (Graphics().MeasureString(text, Me.Font).ToSize.Width)) \ 2, _
+                                          X + (Width - (GetGraphics().MeasureString(text, Me.TextFont).ToSize.Width)) \ 2, _
                                           Y + 1)
                 Case HorizontalAlignment.Right
-                    Graphics().DrawString(text, _
-                                          Me.Font, _
+                    GetGraphics().DrawString(text, _
+                                          Me.TextFont, _
                                           New SolidBrush(textColor), _
-                                          X + Width - (Graphics().MeasureString(text, Me.Font).ToSize.Width) - 2, _
+                                          X + Width - (GetGraphics().MeasureString(text, Me.TextFont).ToSize.Width) - 2, _
                                           Y + 1)
             End Select
-            Me.Paint(Me.Bounds)
+            Me.Delete(Me.Rect)
 
             m_hasText = True
         End Sub
@@ -62,9 +62,12 @@ Namespace Casino.TableGame
             If m_hasText Then
                 Dim srccrop As Rectangle = New Rectangle(X + 2, Y + 3, Width - 4, Height - 6 - m_lineHeight)
                 Dim destcrop As Rectangle = New Rectangle(X + 2, Y + 3 + m_lineHeight, Width - 4, Height - 6 - m_lineHeight)
-                Graphics().DrawImage(Canvas(), destcrop, srccrop, GraphicsUnit.Pixel)
+                ' The lines are copied out first: drawing a bitmap onto itself smears them.
+                Dim lines As Bitmap = GetBitmap().Clone(srccrop, GetBitmap().PixelFormat)
+                GetGraphics().DrawImage(lines, destcrop, New Rectangle(0, 0, srccrop.Width, srccrop.Height), GraphicsUnit.Pixel)
+                lines.Dispose()
                 Dim bg As New SolidBrush(Color.Black)
-                Graphics().FillRectangle(bg, X + 2, Y + 3, Width - 4, m_lineHeight)
+                GetGraphics().FillRectangle(bg, X + 2, Y + 3, Width - 4, m_lineHeight)
                 bg.Dispose()
             End If
         End Sub

@@ -9,7 +9,7 @@ Namespace Casino.TableGame
         Inherits TableGame
 
         Private WithEvents m_btnAnnounceBet As CGButton
-        Private WithEvents m_wheel As RouletteWheel
+        Private WithEvents m_wheel As Casino.Roulette.Roulette
         Private WithEvents m_btnNeighbourBet As CGButton
 
 #Region "Enums"
@@ -180,7 +180,7 @@ Namespace Casino.TableGame
             ' Line height is (138 - 2) \ 12 = 11 pixels, so twelve results fit.
             m_table = New ResultHistoryPanel(Me, New Rectangle(3, 36, 30, 138), 1)
             m_table.TotalLines = 12
-            m_table.Font = New Font("Tahoma", 8, FontStyle.Regular)
+            m_table.TextFont = New Font("Tahoma", 8, FontStyle.Regular)
 
             TableChips = CType(Globals.RM.GetObject("ChipSmall.png"), Bitmap)
             TableChipGray = CType(Globals.RM.GetObject("ChipSmallGray.png"), Bitmap)
@@ -226,7 +226,7 @@ Namespace Casino.TableGame
                     m_layerPuck = 145
             End Select
 
-            m_wheel = New RouletteWheel(Me, m_settings.TableType)
+            m_wheel = New Casino.Roulette.Roulette(Me, m_settings.TableType)
             m_wheel.Location = New Point(176, 19)
 
             m_resultBox = New RouletteResultBox(m_settings.TableType)
@@ -345,11 +345,8 @@ Namespace Casino.TableGame
                 End If
             Next
 
-            ' The wheel number is not checked here. This area pays whenever it holds a bet.
-            If m_settings.TableType = Type.American AndAlso _
-                BetAreas(m_outsideRows).Bet > 0 Then
-                HandleWinning(m_outsideRows)
-            End If
+            ' The American five-number area (m_outsideRows) is one of the combinations above,
+            ' so the loop pays it when one of its numbers comes, and only then.
 
             '列注(1-36)
             For area As Integer = 6 To 36 Step 3
@@ -373,7 +370,7 @@ Namespace Casino.TableGame
                 m_neighbourReturn += HandleNeighbourBet(keyLight)
 
                 '顏色
-                If RouletteWheel.IsBlack(m_settings.TableType, m_wheel.Number) Then
+                If Casino.Roulette.Roulette.IsBlack(m_settings.TableType, m_wheel.Number) Then
                     keyLight = m_layerPuck + m_shiftIndex + 11 '黑
                 Else
                     keyLight = m_layerPuck + m_shiftIndex + 10 '紅
@@ -501,7 +498,7 @@ Namespace Casino.TableGame
                     m_table.Add("00", Color.Green, HorizontalAlignment.Center)
                 End If
             Else
-                If RouletteWheel.IsBlack(m_settings.TableType, number) Then
+                If Casino.Roulette.Roulette.IsBlack(m_settings.TableType, number) Then
                     m_table.Add(number.ToString(), Color.Yellow, HorizontalAlignment.Left)
                 Else
                     m_table.Add(number.ToString(), Color.Red, HorizontalAlignment.Right)
@@ -592,7 +589,7 @@ Namespace Casino.TableGame
 
             If number <> "0" AndAlso _
                 number <> "00" Then
-                If RouletteWheel.IsBlack(m_settings.TableType, m_wheel.Number) Then
+                If Casino.Roulette.Roulette.IsBlack(m_settings.TableType, m_wheel.Number) Then
                     VoicePlay("vBlack", False)
                 Else
                     VoicePlay("vRed", False)
@@ -660,7 +657,7 @@ Namespace Casino.TableGame
             Dim area, bet As Integer
 
             If m_betInsidePanel2 Is Nothing Then
-                If m_betInsidePanel.DialogResult = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
+                If m_betInsidePanel.Outcome = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
 
                 m_data = CType(m_betInsidePanel.Data, AnnounceBetDialog.BetData)
 
@@ -716,7 +713,7 @@ Namespace Casino.TableGame
                     End If
                 Next
             Else
-                If Me.m_betInsidePanel2.DialogResult = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
+                If Me.m_betInsidePanel2.Outcome = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
 
                 m_data2 = CType(m_betInsidePanel2.Data, NeighbourBetDialog.BetData)
 

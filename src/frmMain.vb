@@ -20,7 +20,7 @@ Public Class frmMain
         Me.ClientSize = New Size(240, 268)
         Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
 
-        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker", "American Roulette", "European Roulette"}
+        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker", "American Roulette", "European Roulette", "Sic Bo", "Craps"}
             m_mnuGames.MenuItems.Add(name, AddressOf mnuGame_Click)
         Next
     End Sub
@@ -80,6 +80,10 @@ Public Class frmMain
                 game = New Casino.TableGame.Roulette(CByte(limit), Casino.TableGame.Roulette.Type.American)
             Case "European Roulette"
                 game = New Casino.TableGame.Roulette(CByte(limit), Casino.TableGame.Roulette.Type.European)
+            Case "Sic Bo"
+                game = New Casino.TableGame.SicBo(New Casino.TableGame.SicBo.Settings(CByte(limit)))
+            Case "Craps"
+                game = New Casino.TableGame.Craps(CByte(limit))
         End Select
 
         HostGame(game)

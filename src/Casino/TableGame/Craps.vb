@@ -182,7 +182,7 @@ Namespace Casino.TableGame
         Private Const DiceIndexRollRight As Integer = 7
         Private RandomDiceMotion() As Random
         Private imgTmpChips() As Bitmap
-        Private tdDices() As Dice
+        Private tdDices() As Sprite
         Private MySettings As Craps.Settings
         Private DiceRollLeftPoints() As Point
         Private DiceRollRightPoints() As Point
@@ -389,7 +389,7 @@ Namespace Casino.TableGame
                                 WinBetValue = .Bet
                             End If
                             .State = BetAreaState.Show
-                            .td.Index = 2
+                            .Chip.Index = 2
                             .Result = New String() {"Bet Win: $ " & WinBetValue.ToString("N2")}
                             WinBetTotal += WinBetValue
                             LoseBetTotal += .Bet
@@ -490,7 +490,7 @@ Namespace Casino.TableGame
                     ' bank along with the win.
                     DiceLoseTotal += .Bet
                     .State = BetAreaState.Show
-                    .td.Index = 2
+                    .Chip.Index = 2
                     WinBetTotal += WinBetValue
                     .Result = New String() {"Bet win: $ " & WinBetValue.ToString("N2")}
                 End If
@@ -502,7 +502,7 @@ Namespace Casino.TableGame
                     .State = BetAreaState.Show
                     .Result = New String() {"Lose: $" & .Bet}
                     DiceLoseTotal += .Bet
-                    .td.Index = 3
+                    .Chip.Index = 3
                 End If
             End With
         End Sub
@@ -635,8 +635,8 @@ Namespace Casino.TableGame
                             .State = BetAreaState.Stand
                             .Result = BetAreas(BetSpot.Come).Result
                             .Visible = True
-                            .td = New Dice(TableChips, 4, .ChipLayer, Me)
-                            .td.Location = .ChipLocation
+                            .Chip = New Sprite(TableChips, 4, .ChipLayer, Me)
+                            .Chip.Location = .ChipLocation
                             ' The odds cap follows the moved bet: bet times
                             ' BetFreeOddsMaxMultiple.
                             BetAreas(i + 6).BetMax = Convert.ToInt32(.Bet * MySettings.BetFreeOddsMaxMultiple)
@@ -655,8 +655,8 @@ Namespace Casino.TableGame
                             .State = BetAreaState.Stand
                             .Result = BetAreas(BetSpot.DontCome).Result
                             .Visible = True
-                            .td = New Dice(TableChips, 4, .ChipLayer, Me)
-                            .td.Location = .ChipLocation
+                            .Chip = New Sprite(TableChips, 4, .ChipLayer, Me)
+                            .Chip.Location = .ChipLocation
                         End With
                         BetAreas(i + 6).BetMax = Convert.ToInt32(BetAreas(i).Bet * MySettings.BetFreeOddsMaxMultiple)
                         BetAreas(i + 6).Enabled = True

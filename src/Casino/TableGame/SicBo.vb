@@ -10,7 +10,7 @@ Namespace Casino.TableGame
         Private Const TICKS_BEFORE_STOPPED As Integer = 3
 
         Private m_iWaiting4Ticks As Integer
-        Private m_RollTables() As ImageStrip
+        Private m_RollTables() As Sprite
         Private m_Randoms() As Random
         Private m_oResults As ResultHistoryPanel
         Private m_oSettings As Settings
@@ -20,6 +20,48 @@ Namespace Casino.TableGame
         Private m_fLoss As Double
         Private m_iTickCount As Integer
 #End Region
+
+        ''' <summary>
+        ''' Lays out the 50 areas of SicBo.dat, the three dice and the results panel; the roll
+        ''' button rolls and the new button clears the settled areas.
+        ''' </summary>
+        Public Sub New(ByVal settings As Settings)
+            MyBase.New(3)
+
+            Me.Text = "Sic Bo"
+            Me.m_oSettings = settings
+            Me.BetTotalMin = settings.BetTotalMin
+            Me.BetTotalMax = settings.BetTotalMax
+            Me.WinLimit = settings.WinLimit
+            Me.TableChips = CType(RM.GetObject("ChipSmall.png"), Bitmap)
+            Me.TableChipGray = CType(RM.GetObject("ChipSmallGray.png"), Bitmap)
+            Me.Background = CType(RM.GetObject("SicBoTable.png"), Bitmap)
+
+            Dim dice As Bitmap = CType(RM.GetObject("Dice.png"), Bitmap)
+            ReDim Me.m_RollTables(2)
+            ReDim Me.m_Randoms(2)
+            For i As Integer = 0 To 2
+                Me.m_RollTables(i) = New Sprite(dice, 6, 2, Me)
+                Me.m_RollTables(i).Location = New Point(96 + 20 * i, 170)
+                Me.m_Randoms(i) = New Random()
+            Next
+
+            Me.m_oResults = New ResultHistoryPanel(Me, New Rectangle(4, 130, 60, 90), 1)
+            Me.m_oResults.TotalLines = 8
+            Me.m_oResults.TextFont = New Font("Tahoma", 8, FontStyle.Regular)
+
+            Me.m_tmrRoll = New Timer()
+            Me.m_tmrRoll.Interval = 100
+            Me.m_iWaiting4Ticks = TICKS_BEFORE_STOPPED
+            Me.m_sndRoll = New SoundEffect("SicBoDice.wav")
+
+            Me.LoadData(CType(RM.GetObject("SicBo.dat"), String))
+            AddHandler Me.ButtonRoll_Clicked, AddressOf BtnRoll_ClickEvent
+            AddHandler Me.ButtonNew_Clicked, AddressOf RemoveOldBets
+
+            Me.Draw()
+            Me.Info("Place your bets")
+        End Sub
 
         ''' <summary>
         ''' Snapshots every area holding a positive bet, keyed by area index, so the same bets can
@@ -178,7 +220,7 @@ Namespace Casino.TableGame
             With Me.BetAreas(i)
                 If .Bet > 0 Then
                     j = .Bet * .Odds
-                    .UnderlayImage.Index = 2
+                    .Chip.Index = 2
 
                     m_fWins += j
                     m_fLoss += .Bet

@@ -26,30 +26,6 @@ Public Class DiceTests
         End Function
     End Class
 
-    Private Shared Function Area(ByVal game As Game, ByVal text As String) As TableGame.BetArea
-        Return CType(Member(game, "BetAreas"), TableGame.BetArea()).Single(Function(a) a.Text = text)
-    End Function
-
-    Private Shared Sub Bet(ByVal game As Game, ByVal ParamArray texts() As String)
-        For Each text As String In texts
-            Dim bounds As Rectangle = Area(game, text).Bounds
-            Press(game, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2)
-        Next
-    End Sub
-
-    Private Shared Sub AwaitResult(ByVal game As Game)
-        Dim newGame As Control = CType(Member(game, "BtnNewGame"), Control)
-        Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
-        While Not newGame.Visible AndAlso DateTime.Now < deadline
-            Application.DoEvents()
-            Threading.Thread.Sleep(5)
-        End While
-    End Sub
-
-    Private Shared Sub NewGame(ByVal game As Game)
-        Tap(CType(Member(game, "BtnNewGame"), Control))
-    End Sub
-
     ''' <summary>
     ''' Rolls Sic Bo; faces, when given, are where the three dice stop.
     ''' </summary>

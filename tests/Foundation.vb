@@ -96,6 +96,40 @@ Friend Module Foundation
     End Function
 
     ''' <summary>
+    ''' The area of a table game that bears this text.
+    ''' </summary>
+    Public Function Area(ByVal game As Game, ByVal text As String) As TableGame.TableGame.BetArea
+        Return CType(Member(game, "BetAreas"), TableGame.TableGame.BetArea()).Single(Function(a) a.Text = text)
+    End Function
+
+    ''' <summary>
+    ''' A tap on the middle of each named area of a table game: one chip each.
+    ''' </summary>
+    Public Sub Bet(ByVal game As Game, ByVal ParamArray texts() As String)
+        For Each text As String In texts
+            Dim bounds As Rectangle = Area(game, text).Bounds
+            Press(game, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Waits until a table game shows its result, and for its workers.
+    ''' </summary>
+    Public Sub AwaitResult(ByVal game As Game)
+        Dim newGame As Control = CType(Member(game, "BtnNewGame"), Control)
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
+        While Not newGame.Visible AndAlso DateTime.Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(5)
+        End While
+        Settle(game)
+    End Sub
+
+    Public Sub NewGame(ByVal game As Game)
+        Tap(CType(Member(game, "BtnNewGame"), Control))
+    End Sub
+
+    ''' <summary>
     ''' A main window on screen, with no game open yet.
     ''' </summary>
     Public Function MainWindow() As frmMain

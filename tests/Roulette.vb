@@ -7,33 +7,6 @@ Imports BRARETEC.Casino.TableGame
 ''' </summary>
 Public Class RouletteTests
 
-    Private Shared Function Areas(ByVal game As Game) As TableGame.BetArea()
-        Return CType(Member(game, "BetAreas"), TableGame.BetArea())
-    End Function
-
-    Private Shared Function Area(ByVal game As Game, ByVal text As String) As TableGame.BetArea
-        Return Areas(game).Single(Function(a) a.Text = text)
-    End Function
-
-    ''' <summary>
-    ''' A tap on the middle of each named area, one $5 chip each.
-    ''' </summary>
-    Private Shared Sub Bet(ByVal game As Game, ByVal ParamArray texts() As String)
-        For Each text As String In texts
-            Dim bounds As Rectangle = Area(game, text).Bounds
-            Press(game, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2)
-        Next
-    End Sub
-
-    Private Shared Sub Await(ByVal game As Game, ByVal done As Func(Of Boolean))
-        Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
-        While Not done() AndAlso DateTime.Now < deadline
-            Application.DoEvents()
-            Threading.Thread.Sleep(5)
-        End While
-        Settle(game)
-    End Sub
-
     ''' <summary>
     ''' Spins and waits for the result; number, when given, is where the ball stops.
     ''' </summary>
@@ -43,12 +16,7 @@ Public Class RouletteTests
             Dim wheel As Object = Member(game, "m_wheel")
             wheel.GetType().GetField("m_iNumber", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(wheel, number)
         End If
-        Dim newGame As Control = CType(Member(game, "BtnNewGame"), Control)
-        Await(game, Function() newGame.Visible)
-    End Sub
-
-    Private Shared Sub NewGame(ByVal game As Game)
-        Foundation.Tap(CType(Member(game, "BtnNewGame"), Control))
+        AwaitResult(game)
     End Sub
 
     Private Shared Function Dialog(Of T As Control)(ByVal game As Game) As T

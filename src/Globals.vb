@@ -45,7 +45,18 @@ Friend Module Globals
     End Enum
 
     Public NotInheritable Class [Const]
-        Public Shared ReadOnly MAGENTA_BRUSH As New SolidBrush(Color.Magenta)
+        Private Shared ReadOnly s_magenta As New Threading.ThreadLocal(Of SolidBrush)(Function() New SolidBrush(Color.Magenta))
+
+        ''' <summary>
+        ''' Clears the upper layers to their transparent colour. Each thread has its own brush:
+        ''' the workers draw while the window paints, and one brush used by both at once fails
+        ''' under Mono.
+        ''' </summary>
+        Public Shared ReadOnly Property MAGENTA_BRUSH() As SolidBrush
+            Get
+                Return s_magenta.Value
+            End Get
+        End Property
         Public Const APP_NAME As String = "BRARETEC"
         Public Const MAX_WIN_LIMIT_MULTIPLE As Integer = 10
         Public Const TOTAL As String = "Total: $"

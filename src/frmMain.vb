@@ -20,7 +20,7 @@ Public Class frmMain
         Me.ClientSize = New Size(240, 268)
         Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
 
-        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker", "American Roulette", "European Roulette", "Sic Bo", "Craps"}
+        For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker", "American Roulette", "European Roulette", "Sic Bo", "Craps", "Fruit Slots", "Lucky Sevens", "Sporting Chance"}
             m_mnuGames.MenuItems.Add(name, AddressOf mnuGame_Click)
         Next
     End Sub
@@ -50,7 +50,12 @@ Public Class frmMain
     Private Sub mnuGame_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim name As String = CType(sender, MenuItem).Text
 
-        Using limits As New frmLimits(frmLimits.LimitsType.Table)
+        Dim type As frmLimits.LimitsType = frmLimits.LimitsType.Table
+        If SlotType(name) >= 0 Then
+            type = frmLimits.LimitsType.Slots
+        End If
+
+        Using limits As New frmLimits(type)
             If limits.ShowDialog(Me) = DialogResult.OK Then
                 OpenGame(name, limits.Limit)
             End If
@@ -84,10 +89,21 @@ Public Class frmMain
                 game = New Casino.TableGame.SicBo(New Casino.TableGame.SicBo.Settings(CByte(limit)))
             Case "Craps"
                 game = New Casino.TableGame.Craps(CByte(limit))
+            Case "Fruit Slots", "Lucky Sevens", "Sporting Chance"
+                ' A slot machine: limit is the coin value.
+                Dim slot As New Casino.slots.SinglePayLine.Settings(CType(SlotType(name), Casino.slots.SinglePayLine.Settings.SlotType), limit)
+                game = New Casino.slots.SinglePayLine(slot)
         End Select
 
         HostGame(game)
         Return game
+    End Function
+
+    ''' <summary>
+    ''' The slot type the menu names, or -1 for a table.
+    ''' </summary>
+    Private Shared Function SlotType(ByVal name As String) As Integer
+        Return Array.IndexOf(New String() {"Fruit Slots", "Lucky Sevens", "Sporting Chance"}, name)
     End Function
 
     ''' <summary>
@@ -136,6 +152,16 @@ Public Class frmMain
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         CloseGame()
         MyBase.OnFormClosing(e)
+    End Sub
+
+    ''' <summary>
+    ''' A window disposed without closing still lets its game's worker finish first.
+    ''' </summary>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            CloseGame()
+        End If
+        MyBase.Dispose(disposing)
     End Sub
 
     Private Sub mnuExit_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -22,7 +22,7 @@ Namespace Casino
 
 #Region " Member Variables "
         Private m_layers() As Bitmap
-        Private m_graphics() As Graphics
+        Private m_graphics() As ThreadLocal(Of Graphics)
         Private m_background As Bitmap
         Private m_keyColour As New ImageAttributes
         Private m_info() As String = New String() {}
@@ -65,11 +65,11 @@ Namespace Casino
             ReDim m_graphics(layers)
             For layer As Integer = 0 To layers
                 m_layers(layer) = New Bitmap(GAME_WIDTH, GAME_HEIGHT)
-                m_graphics(layer) = Graphics.FromImage(m_layers(layer))
+                m_graphics(layer) = LayerGraphics(m_layers(layer))
                 If layer = 0 Then
-                    m_graphics(layer).Clear(Color.Black)
+                    Me(layer).Clear(Color.Black)
                 Else
-                    m_graphics(layer).FillRectangle([Const].MAGENTA_BRUSH, 0, 0, GAME_WIDTH, GAME_HEIGHT)
+                    Me(layer).FillRectangle([Const].MAGENTA_BRUSH, 0, 0, GAME_WIDTH, GAME_HEIGHT)
                 End If
             Next
             m_keyColour.SetColorKey(Color.Magenta, Color.Magenta)
@@ -87,11 +87,19 @@ Namespace Casino
 #End Region
 
 #Region " Layers "
+        ''' <summary>
+        ''' The layer's Graphics for the calling thread: the workers draw while the window
+        ''' paints, and one Graphics used by two threads at once fails.
+        ''' </summary>
         Default Public ReadOnly Property Item(ByVal layer As Integer) As Graphics
             Get
-                Return m_graphics(layer)
+                Return m_graphics(layer).Value
             End Get
         End Property
+
+        Private Shared Function LayerGraphics(ByVal layer As Bitmap) As ThreadLocal(Of Graphics)
+            Return New ThreadLocal(Of Graphics)(Function() Graphics.FromImage(layer), True)
+        End Function
 
         Public ReadOnly Property TotalLayers() As Integer
             Get
@@ -377,6 +385,9 @@ Namespace Casino
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing Then
                 For layer As Integer = 0 To m_layers.Length - 1
+                    For Each g As Graphics In m_graphics(layer).Values
+                        g.Dispose()
+                    Next
                     m_graphics(layer).Dispose()
                     m_layers(layer).Dispose()
                 Next

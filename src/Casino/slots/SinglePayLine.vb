@@ -78,10 +78,10 @@ Public NotInheritable Class SinglePayLine
 
     ' IMAGELISTS
 
-    Private m_imageStrips() As Scale_Image
+    Private m_imageStrips() As Sprite
     Private m_holdImageStrip As ClickState2
 
-    Private m_backgrounds() As BackgroundLabel
+    Private m_backgrounds() As ClickableLabel
 
     ' RECTANGLES
 
@@ -118,12 +118,92 @@ Public NotInheritable Class SinglePayLine
 
 #End Region
 
+#Region " Construction "
+
+    ''' <summary>
+    ''' The machine of the settings' slot type: the pay table over the reels, the Collect, More,
+    ''' Bet Max and Spin buttons, the coin slot over the reels, and the credits, win and bet
+    ''' counters. The idle marquee runs until a bet is made.
+    ''' </summary>
+    Public Sub New(ByVal settings As Settings)
+        MyBase.New(4, New ReelData(settings.Type))
+
+        m_settings = settings
+        Select Case settings.Type
+            Case Settings.SlotType.FruitSlots
+                Text = "Fruit Slots"
+            Case Settings.SlotType.LuckySevens
+                Text = "Lucky Sevens"
+            Case Else
+                Text = "Sporting Chance"
+        End Select
+
+        ' 0 the machine, 1 to 4 the buttons, 5 the coin slot, 6 the pay table.
+        m_images = New Bitmap() { _
+            CType(RM.GetObject("SlotMachine.png"), Bitmap), _
+            CType(RM.GetObject("SlotCollect.png"), Bitmap), _
+            CType(RM.GetObject("SlotMore.png"), Bitmap), _
+            CType(RM.GetObject("SlotBetMax.png"), Bitmap), _
+            CType(RM.GetObject("SlotSpin.png"), Bitmap), _
+            CType(RM.GetObject("SlotCoinSlot.png"), Bitmap), _
+            CType(RM.GetObject(settings.Type.ToString() & "PayTable.png"), Bitmap)}
+        Background = m_images(0)
+
+        ' The buttons show released (0), pressed (1) and disabled (2); the coin slot pressed (0),
+        ' released (1) and the coin dropping (2 to 4).
+        ReDim m_imageStrips(4)
+        For i As Integer = 0 To 3
+            m_imageStrips(i) = New Sprite(m_images(i + 1), 3, 2, Me)
+            m_imageStrips(i).Location = New Point(2 + 60 * i, 222)
+            m_imageStrips(i).Index = 2
+        Next
+        m_imageStrips(4) = New Sprite(m_images(5), 5, 2, Me)
+        m_imageStrips(4).Visible = False
+        m_imageStrips(4).Location = New Point(186, 158)
+
+        ' Credits, win and bet.
+        Dim digits As Bitmap = CType(RM.GetObject("SlotDigits.png"), Bitmap)
+        Dim widths() As Integer = {7, 7, 7, 7, 7, 7, 7, 7, 7, 7}
+        Dim places() As Point = {New Point(8, 158), New Point(176, 194), New Point(8, 194)}
+        ReDim m_backgrounds(2)
+        For i As Integer = 0 To 2
+            m_backgrounds(i) = New ClickableLabel(digits, 3, Me, places(i), 56, NUMBERS, widths)
+            m_backgrounds(i).Alignment = HorizontalAlignment.Right
+            m_backgrounds(i).Text = "0"
+        Next
+
+        ' The pay table's columns stand over the reels.
+        m_reelPoint = New Point() {New Point(75, 4), New Point(105, 4), New Point(135, 4)}
+        m_reelClickableArea = ReelArea
+        m_tmrPayTablePrevX = -1
+        m_sound = New SoundEffect("SlotCoin.wav")
+
+        If settings.Type = Settings.SlotType.LuckySevens Then
+            m_checkForWin = AddressOf EvaluateMixedLine
+        Else
+            m_checkForWin = AddressOf EvaluateLine
+        End If
+        AddHandler ReelsStopped, AddressOf EvaluateWin
+
+        GameState = State.Bet
+        m_cellDirection = True
+        m_tmrCellFlash = New Timer()
+        m_tmrCellFlash.Interval = REEL_FLASH_INTERVAL
+        m_tmrCellFlash.Enabled = True
+
+        Info(DEFAULT_INFO)
+        Draw()
+    End Sub
+
+#End Region
+
 #Region " Destruction "
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
 
         ' Stopped first so CellFlash cannot draw while the images below are released.
         m_tmrCellFlash.Enabled = False
+        If m_tmrPayTable IsNot Nothing Then StopPayTable()
 
         Dim i As Integer = 0
         ' The body runs before the test, so m_images must hold at least one element.
@@ -165,7 +245,7 @@ Public NotInheritable Class SinglePayLine
         Dim iReel As Integer = 0
         Do
 
-            Dim rctReel As Rectangle = m_imageStrips(iReel).Bounds
+            Dim rctReel As Rectangle = m_imageStrips(iReel).Rect
 
             If rctReel.Contains(e.X, e.Y) AndAlso m_imageStrips(iReel).Index <> 2 Then
 
@@ -237,14 +317,14 @@ Public NotInheritable Class SinglePayLine
             ' the position at release decides the action.
             If m_holdImageStrip.WithinBounds Then
 
-                If Not m_imageStrips(m_holdImageStrip.Index).Bounds.Contains(e.X, e.Y) Then
+                If Not m_imageStrips(m_holdImageStrip.Index).Rect.Contains(e.X, e.Y) Then
 
                     m_holdImageStrip.WithinBounds = False
                     m_imageStrips(m_holdImageStrip.Index).Index = 0
                 End If
             Else
 
-                If m_imageStrips(m_holdImageStrip.Index).Bounds.Contains(e.X, e.Y) Then
+                If m_imageStrips(m_holdImageStrip.Index).Rect.Contains(e.X, e.Y) Then
                     m_holdImageStrip.WithinBounds = True
                     m_imageStrips(m_holdImageStrip.Index).Index = 1
                 End If
@@ -534,6 +614,7 @@ Public NotInheritable Class SinglePayLine
 
             ' if all symbols are the same (i.e.blanks or a win)
 
+            If Not Reel.Blanks Then column = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
             If Reel.Blanks Then
                 If Not Reel.IsBlank(Reel.SymbolAt(0, ReelData.SymbolLocation.Center)) Then column = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
             End If

@@ -11,6 +11,11 @@ Public Class frmMain
     Private m_bank As Double = START_BANK
     Private m_game As Casino.Game
     Private m_mnuGames As New MenuItem("Games")
+    Private m_mnuPractice As New MenuItem("Practice")
+    ''' <summary>
+    ''' A practice game plays with the panel's bank, so the player's bank stays as it was.
+    ''' </summary>
+    Private m_practice As Boolean
 
     Public Sub New()
         Me.Text = [Const].APP_NAME
@@ -18,10 +23,13 @@ Public Class frmMain
         Me.MaximizeBox = False
         Me.KeyPreview = True
         Me.ClientSize = New Size(240, 268)
-        Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, New MenuItem("Exit", AddressOf mnuExit_Click)})
+        Me.Menu = New MainMenu(New MenuItem() {m_mnuGames, m_mnuPractice, New MenuItem("Exit", AddressOf mnuExit_Click)})
 
         For Each name As String In New String() {"Baccarat", "Blackjack", "6:5 Blackjack", "Caribbean Poker", "Casino War", "Pai Gow Poker", "American Roulette", "European Roulette", "Sic Bo", "Craps", "Fruit Slots", "Lucky Sevens", "Sporting Chance"}
             m_mnuGames.MenuItems.Add(name, AddressOf mnuGame_Click)
+        Next
+        For Each name As String In New String() {"Blackjack", "Caribbean Poker", "Casino War", "Craps"}
+            m_mnuPractice.MenuItems.Add(name, AddressOf mnuPractice_Click)
         Next
     End Sub
 
@@ -99,6 +107,56 @@ Public Class frmMain
         Return game
     End Function
 
+    Private Sub mnuPractice_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim panel As Practice.Practice = PracticePanel(CType(sender, MenuItem).Text)
+
+        Using practice As New frmLimits(panel)
+            If practice.ShowDialog(Me) = DialogResult.OK Then
+                StartPractice(panel)
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The settings panel of the game the Practice menu names, at the low limit and the bank.
+    ''' </summary>
+    Friend Function PracticePanel(ByVal name As String) As Practice.Practice
+        Dim bank As Integer = CInt(Math.Min(Me.Bank, Integer.MaxValue))
+        Select Case name
+            Case "Blackjack"
+                Return New Practice.Blackjack(0, bank)
+            Case "Caribbean Poker"
+                Return New Practice.CarribbeanPoker(0, bank)
+            Case "Casino War"
+                Return New Practice.CasinoWar(0, bank)
+            Case Else
+                Return New Practice.Craps(0, bank)
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Opens the game of the panel with its settings and its bank.
+    ''' </summary>
+    Friend Function StartPractice(ByVal panel As Practice.Practice) As Casino.Game
+        Dim settings As Object = panel.Settings()
+        Dim game As Casino.Game
+
+        If TypeOf settings Is Casino.CardGame.Blackjack.Settings Then
+            game = New Casino.CardGame.Blackjack(CType(settings, Casino.CardGame.Blackjack.Settings))
+        ElseIf TypeOf settings Is Casino.CardGame.CaribbeanPoker.Settings Then
+            game = New Casino.CardGame.CaribbeanPoker(CType(settings, Casino.CardGame.CaribbeanPoker.Settings))
+        ElseIf TypeOf settings Is Casino.CardGame.CasinoWar.Settings Then
+            game = New Casino.CardGame.CasinoWar(CType(settings, Casino.CardGame.CasinoWar.Settings))
+        Else
+            game = New Casino.TableGame.Craps(CType(settings, Casino.TableGame.Craps.Settings))
+        End If
+
+        HostGame(game)
+        m_practice = True
+        game.Bank = CDbl(panel.nudBank.Value)
+        Return game
+    End Function
+
     ''' <summary>
     ''' The slot type the menu names, or -1 for a table.
     ''' </summary>
@@ -135,7 +193,10 @@ Public Class frmMain
             Threading.Thread.Sleep(10)
         End While
 
-        m_bank = m_game.Bank
+        If Not m_practice Then
+            m_bank = m_game.Bank
+        End If
+        m_practice = False
         m_game.Dispose()
         m_game = Nothing
         Me.Text = [Const].APP_NAME

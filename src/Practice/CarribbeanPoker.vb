@@ -28,7 +28,7 @@ Namespace Practice
 #Region "Method overrides"
         Public Overrides Function Settings() As Object
             ' Convert.ToByte throws OverflowException when no limit is selected (index -1).
-            Return New CardGame.CaribbeanPoker.Settings(Convert.ToByte(Me.cbxLimits.SelectedIndex))
+            Return New Casino.CardGame.CaribbeanPoker.Settings(Convert.ToByte(Me.cbxLimits.SelectedIndex))
         End Function
 #End Region
     End Class

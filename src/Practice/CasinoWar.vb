@@ -57,7 +57,7 @@ Namespace Practice
 #Region "Method overrides"
         Public Overrides Function Settings() As Object
             ' Convert.ToByte throws OverflowException when no limit is selected (index -1).
-            Dim theSettings As New CardGame.CasinoWar.Settings(Convert.ToByte(Me.cbxLimits.SelectedIndex))
+            Dim theSettings As New Casino.CardGame.CasinoWar.Settings(Convert.ToByte(Me.cbxLimits.SelectedIndex))
 
             theSettings.TotalDecks = Convert.ToInt32(Me.m_nudDecks.Value)
             theSettings.Penetration = Convert.ToInt32(Me.m_nudPenetration.Value)

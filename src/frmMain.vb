@@ -179,7 +179,8 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Asks the game's worker to stop, waits for it, takes the bank back and disposes the game.
+    ''' Asks the game's worker to stop, waits for it, has the game give back what is the player's
+    ''' and not in play, takes the bank back and disposes the game.
     ''' </summary>
     Friend Sub CloseGame()
         If m_game Is Nothing Then
@@ -193,6 +194,15 @@ Public Class frmMain
             Threading.Thread.Sleep(10)
         End While
 
+        ' C clears the chips not yet played, or collects a slot machine's credits and bet; Casino
+        ' War pays a settled round on New; Craps has no C, so its Clear button is pressed.
+        m_game.ShortCutKey(Keys.C)
+        If TypeOf m_game Is Casino.CardGame.CasinoWar Then
+            m_game.ShortCutKey(Keys.N)
+        ElseIf TypeOf m_game Is Casino.TableGame.Craps AndAlso CType(m_game, Casino.TableGame.Craps).BtnClearBets.Visible Then
+            CType(m_game, Casino.TableGame.Craps).BtnClearBets_Click(Nothing, Nothing)
+        End If
+
         If Not m_practice Then
             m_bank = m_game.Bank
         End If
@@ -203,12 +213,24 @@ Public Class frmMain
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' No key reaches the game while a dialog (the message box, a call-bet dialog) shows on it.
+    ''' </summary>
     Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
-        If m_game IsNot Nothing Then
+        If m_game IsNot Nothing AndAlso Not DialogShowing() Then
             m_game.ShortCutKey(e.KeyCode)
         End If
         MyBase.OnKeyDown(e)
     End Sub
+
+    Private Function DialogShowing() As Boolean
+        For Each c As Control In m_game.Controls
+            If TypeOf c Is CGDialog AndAlso c.Visible Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
 
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         CloseGame()

@@ -193,4 +193,72 @@ Public Class FoundationTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ReplacingAGameMidRollStopsItsDice()
+        Using window As frmMain = MainWindow()
+            For Each table As String() In {New String() {"Craps", "Pass line"}, New String() {"Sic Bo", "Small"}}
+                Dim game As Game = window.OpenGame(table(0), 0)
+                Dim bank As Double = game.Bank
+                Bet(game, table(1))
+                game.ShortCutKey(Keys.R)
+                window.OpenGame("Baccarat", 0)
+
+                ' The roll's ticks would draw on the disposed game; its bet was in play and is lost.
+                Dim deadline As DateTime = DateTime.Now.AddSeconds(2)
+                While DateTime.Now < deadline
+                    Application.DoEvents()
+                End While
+                Assert.Equal(bank - 5, window.Bank)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LeavingAGameGivesBackWhatIsNotInPlay()
+        Using window As frmMain = MainWindow()
+            ' Chips not dealt on Baccarat's player spot.
+            Dim game As Game = window.OpenGame("Baccarat", 0)
+            Press(game, 120, 187)
+
+            ' A Casino War round won and not closed with New.
+            game = window.OpenGame("Casino War", 0)
+            Assert.Equal(10000.0, game.Bank)
+            Press(game, 200, 181)
+            Stack(game, "KS", "QH")
+            game.ShortCutKey(Keys.D)
+            Settle(game)
+
+            ' Chips on Craps' pass line before a roll, then credits on a slot machine.
+            game = window.OpenGame("Craps", 0)
+            Assert.Equal(10005.0, game.Bank)
+            Bet(game, "Pass line")
+            game = window.OpenGame("Fruit Slots", 0)
+            Assert.Equal(10005.0, game.Bank)
+            game.ShortCutKey(Keys.Space)
+            Assert.Equal(10000.0, game.Bank)
+            window.OpenGame("Lucky Sevens", 0)
+            Assert.Equal(10005.0, window.Bank)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeysAndTapsWaitForADialog()
+        Using window As frmMain = MainWindow()
+            Dim keyDown As MethodInfo = GetType(frmMain).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim game As Game = window.OpenGame("Casino War", 0)
+            Press(game, 200, 109)
+            game.ShortCutKey(Keys.D)
+
+            ' A tie bet alone: under the message box C does not clear, a tap offers no chips.
+            keyDown.Invoke(window, New Object() {New KeyEventArgs(Keys.C)})
+            Press(game, 10, 10)
+            Assert.Equal(9995.0, game.Bank)
+            Assert.False(CType(Member(game, "m_chipMenu"), ContextMenuStrip).Visible)
+
+            Tap(game.Controls.OfType(Of Casino.MsgBox)().Single().Controls.OfType(Of CGButton)().Single())
+            keyDown.Invoke(window, New Object() {New KeyEventArgs(Keys.C)})
+            Assert.Equal(10000.0, game.Bank)
+        End Using
+    End Sub
+
 End Class

@@ -289,9 +289,12 @@ Namespace Casino
         End Sub
 
         ''' <summary>
-        ''' Offers the chip values at the pointer.
+        ''' Offers the chip values at the pointer while clicks are enabled.
         ''' </summary>
         Protected Overrides Sub OnClick(ByVal e As EventArgs)
+            If m_clicksDisabled Then
+                Return
+            End If
             For Each item As ToolStripMenuItem In m_chipMenu.Items
                 item.Checked = (CInt(item.Tag) = m_chipIndex)
             Next

@@ -793,6 +793,8 @@ Namespace Casino.TableGame
         End Sub
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            ' Stopped first, so a roll under way cannot draw on the disposed layers.
+            tmrDiceRoll.Dispose()
             Dim ChipImage As Bitmap
             For Each ChipImage In imgTmpChips
                 ChipImage = Nothing

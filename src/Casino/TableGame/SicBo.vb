@@ -319,6 +319,8 @@ Namespace Casino.TableGame
         End Sub
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            ' Stopped first, so a roll under way cannot draw on the disposed layers.
+            Me.m_tmrRoll.Dispose()
             Me.m_oResults.Dispose()
             For Each ctl As Control In Me.Controls
                 ctl.Dispose()

@@ -152,7 +152,7 @@ Namespace Casino.TableGame
         ''' <summary>
         ''' Takes back to the bank the bets placed since the last roll; standing bets stay.
         ''' </summary>
-        Protected Sub BtnClearBets_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnClearBets.Click
+        Friend Sub BtnClearBets_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnClearBets.Click
             SoundPlayChip()
             For Each area As BetArea In m_betAreas
                 If area.Bet > 0 AndAlso area.State = BetAreaState.None Then

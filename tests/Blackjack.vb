@@ -182,17 +182,17 @@ Public Class BlackjackTests
             Assert.Equal(bank + 5, game.Bank)
 
             ' Early surrender comes before the peek, so it holds against a blackjack; not against
-            ' an ace under EarlyVs10, nor where the dealer does not peek.
+            ' an ace under EarlyVs10. Against the other up cards it is late surrender.
             bank = window.Bank
             game = Table(window, Sub(s) s.SurrenderCondition = Blackjack.SurrenderCondition.Early, "10S", "AH", "6D", "KC")
             Key(game, Keys.U)
             Assert.Equal(bank - 5, game.Bank)
             Assert.False(Showing(Table(window, Sub(s) s.SurrenderCondition = Blackjack.SurrenderCondition.EarlyVs10, "10S", "AH", "6D", "5C"), "m_btnSurrender"))
             Assert.True(Showing(Table(window, Sub(s) s.SurrenderCondition = Blackjack.SurrenderCondition.EarlyVs10, "10S", "KH", "6D", "5C"), "m_btnSurrender"))
-            Assert.False(Showing(Table(window, Sub(s)
-                                                   s.SurrenderCondition = Blackjack.SurrenderCondition.Early
-                                                   s.DealerPeeksOn = Blackjack.DealerPeeksOn.DoesNotPeek
-                                               End Sub, "10S", "KH", "6D", "5C"), "m_btnSurrender"))
+            bank = window.Bank
+            game = Table(window, Sub(s) s.SurrenderCondition = Blackjack.SurrenderCondition.Early, "KS", "9H", "4D", "8C")
+            Key(game, Keys.U)
+            Assert.Equal(bank - 5, game.Bank)
 
             ' Insurance: against an ace, never, or with a player blackjack only.
             Assert.True(Showing(Table(window, Nothing, "10S", "AH", "6D", "5C"), "m_btnInsurance"))

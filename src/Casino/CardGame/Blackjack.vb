@@ -675,15 +675,16 @@ Namespace Casino.CardGame
         End Function
 
         ''' <summary>
-        ''' Late surrender on the first two cards, or at any time, of a hand not split.
+        ''' Late surrender on the first two cards, or at any time, of a hand not split. Early
+        ''' surrender is late surrender against the up cards it was not offered on before the peek.
         ''' </summary>
         Private Function CanSurrender(ByVal hand As PlayerHand) As Boolean
             If m_handsInPlay > 1 Then
                 Return False
             End If
             Select Case m_settings.SurrenderCondition
-                Case SurrenderCondition.Late
-                    Return hand.TotalCards = 2
+                Case SurrenderCondition.Late, SurrenderCondition.Early, SurrenderCondition.EarlyVs10
+                    Return hand.TotalCards = 2 AndAlso Not EarlySurrenderOffered()
                 Case SurrenderCondition.Anytime
                     Return True
             End Select

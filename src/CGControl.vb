@@ -45,7 +45,7 @@ Friend Class CGControl
         Set(ByVal Value As Font)
             ' The control owns its font. The previous one is disposed on replace and on
             ' Dispose, so a font given here must not be used elsewhere afterwards.
-            If Not m_font Is Nothing Then
+            If Not m_font Is Nothing AndAlso Not m_font Is Value Then
                 m_font.Dispose()
                 m_font = Nothing
             End If

@@ -26,10 +26,12 @@ Friend MustInherit Class CGDialog
             Return Me.m_parent
         End Get
         Set(ByVal Value As Casino.Game)
-            Me.m_parent = Value
-            ' m_parent is assigned before the base Parent, so the ParentChanged handler can
-            ' already use it.
+            ' A new m_parent is assigned before the base Parent, so the ParentChanged handler can
+            ' already use it; on detaching, the old one is kept until the handler has given its
+            ' buttons back.
+            If Value IsNot Nothing Then Me.m_parent = Value
             MyBase.Parent = Value
+            Me.m_parent = Value
         End Set
     End Property
 
@@ -67,7 +69,7 @@ Friend MustInherit Class CGDialog
         End If
 
         ' bmp exists only after the first resize, so a size must be set before the dialog
-        ' paints or is disposed.
+        ' paints.
         bmp = New Bitmap(Me.Bounds.Width, Me.Bounds.Height)
 
         Dim g As Graphics = Graphics.FromImage(bmp)
@@ -81,7 +83,8 @@ Friend MustInherit Class CGDialog
     End Sub
 
     Private Sub CGDialog_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
-        If Me.Enabled Then
+        ' A dialog with no parent is treated as disabled.
+        If Me.Enabled AndAlso MyBase.Parent IsNot Nothing Then
             For Each c As Control In Parent.Controls
                 ' Exact type match. Subclasses of CGButton and buttons already disabled are
                 ' skipped, and buttons inside the dialog are not in Parent.Controls.
@@ -99,7 +102,7 @@ Friend MustInherit Class CGDialog
                 CType(ctrlQueue.Dequeue(), CGButton).Enabled = True
             End While
 
-            m_parent.ClicksDisabled() = False
+            If m_parent IsNot Nothing Then m_parent.ClicksDisabled() = False
         End If
 
         Me.Visible = Me.Enabled
@@ -139,12 +142,14 @@ Friend MustInherit Class CGDialog
     End Property
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        bmp.Dispose()
+        If disposing Then
+            If bmp IsNot Nothing Then bmp.Dispose()
 
-        For Each c As Control In Me.Controls
-            c.Dispose()
-            c = Nothing
-        Next
+            For Each c As Control In Me.Controls
+                c.Dispose()
+                c = Nothing
+            Next
+        End If
 
         MyBase.Dispose(disposing)
     End Sub

@@ -89,7 +89,8 @@ Friend NotInheritable Class Sprite
     End Property
 
     Private Sub Draw()
-        If Not Me.m_visible Then
+        ' A sprite not yet placed is not drawn; its first placement draws it.
+        If Not Me.m_visible OrElse Me.m_screen.IsEmpty Then
             Return
         End If
 

@@ -151,6 +151,16 @@ Public Class DiceTests
                 Assert.Equal(bank, game.Bank)
             Next
             Assert.Equal(5, Area(game, "Don't pass").Bet)
+
+            ' A don't-come bet moved to the 4 with $10 of odds: after the point, a come-out 7
+            ' pays the bet once and hands the odds back.
+            Land(game, 2, 4)
+            Bet(game, "Don't come")
+            Land(game, 2, 2)
+            Bet(game, "Don't come odds 4", "Don't come odds 4")
+            Land(game, 3, 3)
+            Land(game, 3, 4)
+            Assert.Equal(bank - 15 + 5 + 5 + 10, game.Bank)
         End Using
     End Sub
 

@@ -175,6 +175,12 @@ Public Class FoundationTests
             Assert.False(box.Visible)
             Assert.True(deal.Enabled)
             Assert.False(game.ClicksDisabled)
+
+            ' A box taken off the game while it shows gives the game back as well.
+            game.MsgBox("Again")
+            box.Parent = Nothing
+            Assert.True(deal.Enabled)
+            Assert.False(game.ClicksDisabled)
         End Using
     End Sub
 

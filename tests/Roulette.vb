@@ -72,6 +72,8 @@ Public Class RouletteTests
             game.ShortCutKey(Keys.A)
             Dim announce As Control = Dialog(Of Casino.Roulette.AnnounceBetDialog)(game)
             Assert.Equal(4, announce.Controls.OfType(Of ListBox)().Single().Items.Count)
+            ' Nine chips share the $1,000 maximum: $111 a chip at most.
+            Assert.Equal(111D, CType(Member(announce, "BetInput"), NumericUpDown).Maximum)
             Tap(announce, "OK")
             Assert.Equal(9955.0, game.Bank)
             Assert.Equal(10, Area(game, "Trio 0, 2, 3").Bet)
@@ -95,6 +97,7 @@ Public Class RouletteTests
             game.ShortCutKey(Keys.N)
             Dim neighbours As Control = Dialog(Of Casino.Roulette.NeighbourBetDialog)(game)
             CType(Member(neighbours, "BetAmount"), NumericUpDown).Value = 1
+            Assert.Equal("$3", CType(Member(neighbours, "m_tbxTotal"), TextBox).Text)
             Tap(neighbours, "OK")
             game.ShortCutKey(Keys.S)
             Assert.True(Dialog(Of Casino.MsgBox)(game).Visible)
@@ -187,6 +190,27 @@ Public Class RouletteTests
             Tap(neighbours, "OK")
             Assert.All({"6", "34", "17", "25", "2"}, Sub(text) Assert.Equal(5, Area(game, text).Bet))
             Assert.Equal(9975.0, game.Bank)
+
+            ' With $7 left, the doubled trio's $10 is skipped and one $5 chip is placed.
+            game.ShortCutKey(Keys.C)
+            game.Bank = 7
+            game.ShortCutKey(Keys.A)
+            Tap(Dialog(Of Casino.Roulette.AnnounceBetDialog)(game), "OK")
+            Assert.Equal(0, Area(game, "Trio 0, 2, 3").Bet)
+            Assert.Equal(2.0, game.Bank)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InsideAndOutsideMinimums()
+        Using window As frmMain = MainWindow()
+            ' $1 inside and $5 outside at the lowest limit, the six-lines being inside bets.
+            Dim american As Game = window.OpenGame("American Roulette", 0)
+            Assert.Equal(1, Area(american, "Line 31-36").BetMin)
+            Assert.Equal(5, Area(american, "1st 12").BetMin)
+            Dim european As Game = window.OpenGame("European Roulette", 0)
+            Assert.Equal(1, Area(european, "Line 31-36").BetMin)
+            Assert.Equal(5, Area(european, "1st 12").BetMin)
         End Using
     End Sub
 

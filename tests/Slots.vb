@@ -114,6 +114,16 @@ Public Class SlotTests
             Assert.Equal(9993.0, game.Bank)
             InsertCoins(game)
             Assert.Equal(9993.0, game.Bank)
+
+            ' A win past the cap at the $5 coin: the 20,000 credits taken off are worth $100,000.
+            game = window.OpenGame("Fruit Slots", 1)
+            Dim bank As Double = game.Bank
+            InsertCoins(game)
+            game.ShortCutKey(Keys.O)
+            field.SetValue(game, 19999)
+            SpinTo(game, Keys.S, 3, 4, 5)
+            Assert.Equal(8, Credits(game))
+            Assert.Equal(bank - 5 + 100000, game.Bank)
         End Using
     End Sub
 

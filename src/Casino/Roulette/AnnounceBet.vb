@@ -138,9 +138,9 @@ Friend NotInheritable Class AnnounceBet
         With Me.nudBet
             .Parent = Me
             .Bounds = New Rectangle(56, 112, 60, 20)
-            .Maximum = 1000
-            ' Assigning a Value above Maximum throws, so the parent's bet is clamped to the fixed
-            ' limit first.
+            .Maximum = Math.Min(.Maximum, 1000)
+            ' Assigning a Value above Maximum throws, so the parent's bet is clamped to the
+            ' selection's cap, at most 1000, first.
             If parent.Bet > .Maximum Then
                 .Value = .Maximum
             Else

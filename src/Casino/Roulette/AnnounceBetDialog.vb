@@ -162,8 +162,9 @@ Namespace Casino.Roulette
 
                     .Bounds = New System.Drawing.Rectangle(56, 112, 60, 20)
 
-                    .Maximum = 1000
-                    ' Starts from the game's current bet, clamped to the maximum just set.
+                    .Maximum = Math.Min(.Maximum, 1000)
+                    ' Starts from the game's current bet, clamped to the maximum: the cap the
+                    ' selection set above, at most 1000.
                     ' NumericUpDown rejects a Value outside its range.
                     If parent.Bet > .Maximum Then
                         .Value = .Maximum

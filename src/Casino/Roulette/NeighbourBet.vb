@@ -255,6 +255,8 @@ Namespace Casino.Roulette
 
             'Find neighbours of m_tbrNumber.Value.
             Me.FindNeighbours()
+
+            gBoundLines.Dispose()
         End Sub
 
         'Find the neighbours of m_tbrNumber.Value
@@ -312,7 +314,8 @@ Namespace Casino.Roulette
         'Bet changed
         Private Sub nudBet_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles nudBet.ValueChanged
             'Set chip total value
-            Me.m_tbxBetTotal.Text = "$" & (Int32.Parse(Me.nudBet.Text) * Int32.Parse(Me.m_tbxChipTotal.Text))
+            ' Value, not Text: the edit text changes only after ValueChanged.
+            Me.m_tbxBetTotal.Text = "$" & (CInt(Me.nudBet.Value) * Int32.Parse(Me.m_tbxChipTotal.Text))
         End Sub
 
         'Control receives focus.

@@ -182,6 +182,7 @@ Namespace Casino.Roulette
             Me.m_rsbResult.DisplayNumber(num)
             Me.UpdateNumbers()
 
+            g.Dispose()
 
         End Sub
 
@@ -243,7 +244,8 @@ Namespace Casino.Roulette
         Private Sub UpdateTotal(ByVal sender As Object, ByVal e As EventArgs) Handles BetAmount.ValueChanged
             ' The total is the stake per chip times the chip count. For example, $5 x 5 chips
             ' gives $25.
-            Me.m_tbxTotal.Text = "$" & CInt(Int32.Parse(Me.BetAmount.Text) * Int32.Parse(Me.m_tbxNumberOfBets.Text))
+            ' Value, not Text: the edit text changes only after ValueChanged, and may not be a number.
+            Me.m_tbxTotal.Text = "$" & CInt(Me.BetAmount.Value * Int32.Parse(Me.m_tbxNumberOfBets.Text))
         End Sub
 
         Private Sub GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles BetAmount.GotFocus, m_nudNeighbours.GotFocus

@@ -31,7 +31,7 @@ Namespace Casino.Roulette
         Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
             Dim brFill As New SolidBrush(Me.m_NumberColor)
 
-            Me.CreateGraphics.FillRectangle(brFill, 0, 0, BOX_WIDTH, BOX_HEIGHT)
+            e.Graphics.FillRectangle(brFill, 0, 0, BOX_WIDTH, BOX_HEIGHT)
 
             brFill.Dispose()
             brFill = Nothing
@@ -39,16 +39,16 @@ Namespace Casino.Roulette
             Dim pen As New Pen(Color.White)
 
             ' Width and height minus 1 keep the right and bottom edges inside the 30 by 30 box.
-            Me.CreateGraphics.DrawRectangle(pen, 0, 0, BOX_WIDTH - 1, BOX_HEIGHT - 1)
+            e.Graphics.DrawRectangle(pen, 0, 0, BOX_WIDTH - 1, BOX_HEIGHT - 1)
 
             pen.Dispose()
             pen = Nothing
 
-            Dim MsgSize = Me.CreateGraphics.MeasureString(Me.m_NumberText, Me.Font).ToSize
+            Dim MsgSize = e.Graphics.MeasureString(Me.m_NumberText, Me.Font).ToSize
 
             brFill = New SolidBrush(Color.White)
             ' Centres the text using integer halves of the spare space.
-            Me.CreateGraphics.DrawString(Me.m_NumberText, Me.Font, brFill, (Me.Width - MsgSize.Width) \ 2, _
+            e.Graphics.DrawString(Me.m_NumberText, Me.Font, brFill, (Me.Width - MsgSize.Width) \ 2, _
              (Me.Height - MsgSize.Height) \ 2)
 
             brFill.Dispose()

@@ -220,7 +220,8 @@ Namespace Casino.TableGame
                             For i1 = BetSpot.Come4 To BetSpot.Come10
                                 BetLoseCheck(i1, LoseDice)
                             Next
-                            For i1 = BetSpot.DontCome4 To BetSpot.DontCome10
+                            ' On a come-out 7, don't-come odds are handed back rather than won.
+                            For i1 = BetSpot.DontComeOdds4 To BetSpot.DontComeOdds10
                                 If BetAreas(i1).Bet > 0 Then
                                     LoseBetTotal += BetAreas(i1).Bet
                                     BetAreas(i1).State = BetAreaState.Show

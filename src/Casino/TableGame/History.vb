@@ -67,19 +67,21 @@ Friend Class History
     Public Sub AddString(ByVal str As String, ByVal color As Color, ByVal alignment As HorizontalAlignment)
 
         Me.ScrollLinesDown()
+        Dim brush As New SolidBrush(color)
         Select Case alignment
             Case HorizontalAlignment.Left
-                cgGraphics.DrawString(str, myFonts, New SolidBrush(color), Me.X + 3, Me.Y + 1)
+                cgGraphics.DrawString(str, myFonts, brush, Me.X + 3, Me.Y + 1)
 
             Case HorizontalAlignment.Center
                 Dim textSize As Size = cgGraphics.MeasureString(str, myFonts).ToSize
-                cgGraphics.DrawString(str, myFonts, New SolidBrush(color), Me.X + ((Me.Width - textSize.Width) \ 2), Me.Y + 1)
+                cgGraphics.DrawString(str, myFonts, brush, Me.X + ((Me.Width - textSize.Width) \ 2), Me.Y + 1)
 
             Case HorizontalAlignment.Right
                 Dim textSize As Size = cgGraphics.MeasureString(str, myFonts).ToSize
-                cgGraphics.DrawString(str, myFonts, New SolidBrush(color), Me.X + Me.Width - textSize.Width - 2, Me.Y + 1)
+                cgGraphics.DrawString(str, myFonts, brush, Me.X + Me.Width - textSize.Width - 2, Me.Y + 1)
 
         End Select
+        brush.Dispose()
         Me.Paint(innerLayer)
 
         Me.m_displayed = True

@@ -35,22 +35,24 @@ Namespace Casino.TableGame
         Public Sub Add(ByVal text As String, ByVal textColor As Color, ByVal textAlign As HorizontalAlignment)
             ShiftLines()
 
+            Dim brush As New SolidBrush(textColor)
             Select Case textAlign
                 Case HorizontalAlignment.Left
-                    GetGraphics().DrawString(text, Me.TextFont, New SolidBrush(textColor), X + 3, Y + 1)
+                    GetGraphics().DrawString(text, Me.TextFont, brush, X + 3, Y + 1)
                 Case HorizontalAlignment.Center
                     GetGraphics().DrawString(text, _
                                           Me.TextFont, _
-                                          New SolidBrush(textColor), _
+                                          brush, _
                                           X + (Width - (GetGraphics().MeasureString(text, Me.TextFont).ToSize.Width)) \ 2, _
                                           Y + 1)
                 Case HorizontalAlignment.Right
                     GetGraphics().DrawString(text, _
                                           Me.TextFont, _
-                                          New SolidBrush(textColor), _
+                                          brush, _
                                           X + Width - (GetGraphics().MeasureString(text, Me.TextFont).ToSize.Width) - 2, _
                                           Y + 1)
             End Select
+            brush.Dispose()
             Me.Delete(Me.Rect)
 
             m_hasText = True

@@ -699,7 +699,8 @@ Namespace Casino.TableGame
 
                         b3 = CheckIfMaxLimit(bet, BetAreas(col1))
 
-                        If b3 > 0 Then
+                        ' The bank must cover the stake itself, doubled where the entry says so.
+                        If b3 > 0 AndAlso b3 <= Bank Then
                             ' A chip sprite is created only on the first stake in an area. Later
                             ' stakes add to the same chip.
                             If BetAreas(col1).Bet = 0 Then
@@ -763,8 +764,9 @@ Namespace Casino.TableGame
                 col = lines(idx).Split("|")
                 areas(idx) = New BetArea(New Rectangle(Integer.Parse(col(1)), Integer.Parse(col(2)), Integer.Parse(col(3)) + 1, Integer.Parse(col(4)) + 1), New Point(Integer.Parse(col(5)), Integer.Parse(col(6))), col(0), New Integer() {Integer.Parse(col(7)), 1}, Integer.Parse(col(8)))
 
-                ' Areas above 145 use the outside minimum. All others use the inside minimum.
-                If idx > 145 Then
+                ' The dozens, columns and even-money areas (from 145 on the European table, from
+                ' 150 on the American) use the outside minimum. All others use the inside minimum.
+                If idx >= If(m_settings.TableType = Type.European, 145, 150) Then
                     areas(idx).BetMin = m_settings.BetOutsideMin
                 Else
                     areas(idx).BetMin = m_settings.BetInsideMin

@@ -7,7 +7,7 @@ Public NotInheritable Class SinglePayLine
 
     ''' <summary>
     ''' MoreMax clamps insertions to this cap. When a win pushes Credits above it, EvaluateWin takes
-    ''' 20000 off Credits and adds 20000 to Bank.
+    ''' 20000 off Credits and adds their worth, 20000 coins, to Bank.
     ''' </summary>
     Private Const MAX_CREDITS As Integer = 20000
 
@@ -203,6 +203,7 @@ Public NotInheritable Class SinglePayLine
 
         ' Stopped first so CellFlash cannot draw while the images below are released.
         m_tmrCellFlash.Enabled = False
+        m_tmrCellFlash.Dispose()
         If m_tmrPayTable IsNot Nothing Then StopPayTable()
 
         Dim i As Integer = 0
@@ -523,10 +524,10 @@ Public NotInheritable Class SinglePayLine
             Credits += winAmount
 
             ' A single subtraction: Credits of 19950 plus a win of 100 gives 20050, which leaves
-            ' 50 credits and adds 20000 to Bank.
+            ' 50 credits and adds 20000 coins to Bank.
             If Credits > MAX_CREDITS Then
                 Credits -= MAX_CREDITS
-                Bank += 20000.0
+                Bank += MAX_CREDITS * CDbl(m_settings.CoinValue)
             End If
 
             m_backgrounds(0).Text = Credits.ToString

@@ -220,6 +220,11 @@ Public Class CardGameTests
         Return String.Join(" ", CType(Member(hand, "FrontCards"), Cards.Deck.Card()).Select(Function(c) c.ToString()))
     End Function
 
+    Private Shared Function Back(ByVal game As Game) As String
+        Dim hand As Object = Hands(game, "CardHand")(1)
+        Return String.Join(" ", CType(Member(hand, "BackCards"), Cards.Deck.Card()).Select(Function(c) c.ToString()))
+    End Function
+
     <Fact>
     Public Sub PaiGowPokerPlaysTheSplitAgainstTheDealersHouseWay()
         Using window As frmMain = MainWindow()
@@ -275,6 +280,46 @@ Public Class CardGameTests
             Tap(CType(Member(game, "btnDone"), Control))
             Settle(game)
             Assert.Equal(bank + 10, game.Bank)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PaiGowPokerHouseWayWithTripsStraightsAndTheJoker()
+        Using window As frmMain = MainWindow()
+            Dim game As Game = window.OpenGame("Pai Gow Poker", 0)
+            Press(game, 120, 80)
+            Dim dealer() As String = {"2C", "3C", "4H", "6D", "8C", "9C", "JC"}
+
+            ' Aces over kings: a pair of the aces in front. Seven-card straights: the ace in
+            ' front with the top card left over, or with the king. A straight holding a pair of
+            ' aces made with the joker: the pair in front, with the joker itself.
+            Dim hands()() As String = {
+                New String() {"AS", "AH", "AD", "KC", "KS", "KH", "9D"},
+                New String() {"7S", "6H", "5D", "4C", "3S", "2H", "AD"},
+                New String() {"AS", "KH", "QD", "JC", "10S", "9H", "8D"},
+                New String() {"AH", "KD", "QC", "JS", "10H", "9D", "JK"}}
+            Dim splits() As String = {
+                "Ace Ace / King King King Ace Nine",
+                "Ace Seven / Six Five Four Three Two",
+                "Ace King / Queen Jack Ten Nine Eight",
+                "Ace Joker / King Queen Jack Ten Nine"}
+            For r As Integer = 0 To hands.Length - 1
+                Stack(game, hands(r).Concat(dealer).ToArray())
+                Deal(game)
+                game.ShortCutKey(Keys.H)
+                Assert.Equal(splits(r), Front(game) & " / " & Back(game))
+                Tap(CType(Member(game, "btnDone"), Control))
+                Settle(game)
+                game.ShortCutKey(Keys.N)
+                game.ShortCutKey(Keys.R)
+            Next
+
+            ' Split by hand with the joker behind: the back is the best hand it makes, in order.
+            Stack(game, New String() {"JK", "9S", "8H", "7D", "6C", "KS", "QH"}.Concat(dealer).ToArray())
+            Deal(game)
+            TapCard(game, 5)
+            TapCard(game, 6)
+            Assert.Equal("King Queen / Nine Eight Seven Six Five", Front(game) & " / " & Back(game))
         End Using
     End Sub
 #End Region

@@ -91,6 +91,19 @@ Public Class PracticeTests
             Assert.Equal(2, Control(Of ComboBox)(loaded, "m_cbxInsurance").SelectedIndex)
             Assert.Equal(4D, Control(Of NumericUpDown)(loaded, "m_nudDDonCardNo").Value)
 
+            ' Doubling on 12 to 15 and early surrender load into a panel that doubles up to 11
+            ' and does not peek.
+            Control(Of NumericUpDown)(saved, "m_nudDDTo").Value = 15
+            Control(Of NumericUpDown)(saved, "m_nudDDFrom").Value = 12
+            Control(Of ComboBox)(saved, "m_cbxSurrender").SelectedIndex = 3
+            saved.SaveFile(file)
+            loaded = window.PracticePanel("Blackjack")
+            Control(Of ComboBox)(loaded, "m_cbxDealerPeeksOn").SelectedIndex = 0
+            loaded.LoadFile(file, True)
+            Assert.Equal(12D, Control(Of NumericUpDown)(loaded, "m_nudDDFrom").Value)
+            Assert.Equal(15D, Control(Of NumericUpDown)(loaded, "m_nudDDTo").Value)
+            Assert.Equal(3, Control(Of ComboBox)(loaded, "m_cbxSurrender").SelectedIndex)
+
             ' A file cut short in the double-on-card box: what comes before loads, that box and
             ' the rest stay as they were, and the error message shows.
             Dim bytes() As Byte = IO.File.ReadAllBytes(file)

@@ -378,6 +378,10 @@ Namespace Practice
 
                 Dim controls As Windows.Forms.Control
                 Dim controlType As System.Type
+                ' Surrender and double-from are read before the peek and double-to that limit them,
+                ' so the full surrender list and the widest double-from range are set first.
+                If m_cbxDealerPeeksOn.SelectedIndex = 0 Then m_cbxDealerPeeksOn.SelectedIndex = 3
+                m_nudDDTo.Value = m_nudDDTo.Maximum
                 ' The file has no field names: its layout is the enumeration order of this panel's
                 ' Controls collection, skipping labels. Adding, removing or re-parenting a check
                 ' box, combo box or numeric up-down here changes the layout, and files saved
@@ -392,9 +396,8 @@ Namespace Practice
                             DirectCast(controls, CheckBox).Checked = BitConverter.ToBoolean(dat, intDataPos)
                             intDataPos += 1
                         Case controlType Is GetType(ComboBox)
-                            ' While "Does not peek" is selected, the surrender list has only three
-                            ' items, so a stored surrender index of 3 or 4 throws here. Loading
-                            ' the peek combo later can also move surrender from Early to Late.
+                            ' Loading the peek combo after the surrender combo can move surrender
+                            ' from Early to Late, as choosing "Does not peek" does.
                             DirectCast(controls, ComboBox).SelectedIndex = dat(intDataPos)
                             intDataPos += 1
                         Case controlType Is GetType(NumericUpDown)
@@ -481,8 +484,8 @@ Namespace Practice
 
         ''' <summary>
         ''' From and To limit each other so that From never exceeds To. For example, From 9 and To
-        ''' 11 give To.Minimum 9 and From.Maximum 11. A loaded value is accepted only inside the
-        ''' bound the other one left.
+        ''' 11 give To.Minimum 9 and From.Maximum 11. LoadFile raises To to its maximum first, so a
+        ''' saved From above the To shown still loads.
         ''' </summary>
         Private Sub m_nudDDFrom_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_nudDDFrom.ValueChanged
             m_nudDDTo.Minimum = m_nudDDFrom.Value

@@ -602,6 +602,7 @@ Namespace Casino.CardGame
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             Hands(0).Dispose()
             Hands(1).Dispose()
+            Hands(2).Dispose()
             For Each c As Control In Controls
                 c.Dispose()
                 c = Nothing

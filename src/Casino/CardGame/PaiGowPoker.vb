@@ -385,6 +385,8 @@ Namespace Casino.CardGame
 							End If
 						End If
 					Next
+					' The back hand is the best one the joker makes, ordered highest first.
+					CardHand(1).BackCards = CombinationToMake
 				End If
 
 				If (CardHand(1).BackRanking > CardHand(1).FrontRanking) Then
@@ -1034,7 +1036,7 @@ Namespace Casino.CardGame
 					' Two three of a kinds: a pair from the higher one goes in front.
 					Dim w As Integer = 1
 					Dim w2 As Integer = 0
-					If threeOfaKind(0).FaceValue > threeOfaKind2(0).FaceValue Then
+					If threeOfaKind(0).FaceValue = FaceValue.Ace OrElse threeOfaKind(0).FaceValue > threeOfaKind2(0).FaceValue Then
 						Array.Copy(threeOfaKind, 0, .FrontCards, 0, 2)
 						threeOfaKind2.CopyTo(.BackCards, 0)
 						.BackCards(3) = threeOfaKind(2)
@@ -1356,7 +1358,8 @@ Namespace Casino.CardGame
 						hd = New Cards.Poker(Me.CardHand(handNo).BackCards, True)
 						Me.CardHand(handNo).BackCards = hd.Cards
 						Me.CardHand(handNo).BackRanking = hd.Ranking
-						Return True
+						' The hand is set; only the real joker is still to go back in.
+						GoTo PutJokerBack
 					End If
 					' Reassigning the parameter restores only this method's view. The caller's
 					' array has already lost the pair, so a caller must not read it after a
@@ -1409,10 +1412,12 @@ Namespace Casino.CardGame
 					Case 7
 						If CType(straightCards(0), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
 							straightCards.CopyTo(0, Me.CardHand(handNo).FrontCards, 0, 2)
-							straightCards.CopyTo(1, Me.CardHand(handNo).BackCards, 0, 5)
+							straightCards.CopyTo(2, Me.CardHand(handNo).BackCards, 0, 5)
 						ElseIf CType(straightCards(6), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
+							' The low ace and the top card go in front, the five between behind.
 							straightCards.CopyTo(6, Me.CardHand(handNo).FrontCards, 0, 1)
-							straightCards.CopyTo(0, Me.CardHand(handNo).BackCards, 1, 1)
+							straightCards.CopyTo(0, Me.CardHand(handNo).FrontCards, 1, 1)
+							straightCards.CopyTo(1, Me.CardHand(handNo).BackCards, 0, 5)
 						Else
 							straightCards.CopyTo(0, Me.CardHand(handNo).FrontCards, 0, 2)
 							straightCards.CopyTo(2, Me.CardHand(handNo).BackCards, 0, 5)
@@ -1425,6 +1430,7 @@ Namespace Casino.CardGame
 
 				' Puts the real joker back where its substitute landed, found by IsSameAs, looking
 				' in the front first.
+PutJokerBack:
 				If jokerFree Then
 					' Put the real joker card back in place of its stand-in.
 					Dim found As Boolean = False
@@ -1511,7 +1517,7 @@ Namespace Casino.CardGame
 					Dim bestFront(1) As Cards.Deck.Card
 					Me.CardHand(handNo).FrontCards.CopyTo(bestFront, 0)
 					Dim bestBackRank As Cards.Poker.Rank = Me.CardHand(handNo).BackRanking
-					Dim bestFrontRank As Cards.Poker.Rank = Cards.Poker.Rank.HighCard
+					Dim bestFrontRank As Cards.Poker.Rank = Me.CardHand(handNo).FrontRanking
 
 					Dim valueNo As Integer = 1
 					Do

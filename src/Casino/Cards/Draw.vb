@@ -51,6 +51,7 @@ Namespace Casino.Cards
             Dim g As Graphics = System.Drawing.Graphics.FromImage(bigBitmap)
             g.DrawImage(tempImage, 0, 0)
             g.Dispose()
+            tempImage.Dispose()
             tempImage = Nothing
 
             ' The big sheet is a 4 by 14 grid; integer division drops spare pixels, so a 910 by
@@ -164,6 +165,7 @@ Namespace Casino.Cards
                 bigBitmap = Nothing
             End If
             If (smallCardsBitmap IsNot Nothing) Then
+                smallCardsBitmap.Dispose()
                 smallCardsBitmap = Nothing
             End If
         End Sub

@@ -170,6 +170,9 @@ Namespace Casino.VideoPoker
       Dim fiveOfAKind As Boolean
       Dim unknownCards(4) As Card
       Array.Copy(cards, unknownCards, 5)
+      ' The joker goes last, so the four other cards must all match to pass the check below.
+      unknownCards(jokerIndex) = cards(4)
+      unknownCards(4) = cards(jokerIndex)
 
       fiveOfAKind = True
       Dim hasJoker As Boolean = False
@@ -325,9 +328,9 @@ Namespace Casino.VideoPoker
                 straightLowHigh = sorted(1).FaceValue <= 5
               End If
             Else
-              ' Example: 9, 7, 6 gives diff 3, accepted as a straight.
+              ' Example: 9, 7, 6 gives diff 3, a straight; five ranks span a diff of 4 at most.
               Dim diff As Integer = sorted(0).FaceValue - sorted(sorted.Length - 1).FaceValue
-              straightLowHigh = (diff <= 5 AndAlso diff >= 1)
+              straightLowHigh = (diff <= 4 AndAlso diff >= 1)
             End If
             If Not straightLowHigh AndAlso Not straightFlush Then
               Exit Select
@@ -382,7 +385,7 @@ Namespace Casino.VideoPoker
               End If
             Else
               Dim diff As Integer = sorted(0).FaceValue - sorted(sorted.Length - 1).FaceValue
-              straightLowHigh = (diff <= 5 AndAlso diff >= 1)
+              straightLowHigh = (diff <= 4 AndAlso diff >= 1)
             End If
             If straightFlush And straightLowHigh Then
               If sorted(sorted.Length - 1).FaceValue >= 10 Then
@@ -398,7 +401,8 @@ Namespace Casino.VideoPoker
             End If
           End If
         Case 4
-          ranking = Poker.Rank.FiveOfaKind
+          ' Four deuces rank as four of a kind, which pays their own row below.
+          ranking = Poker.Rank.FourOfaKind
       End Select
     Else
       Dim ranker As New Poker(cards, False)
@@ -515,6 +519,8 @@ Namespace Casino.VideoPoker
         End If
       End With
     Loop While unknownDeck.RemainingCards <> 0
+    ' Four cards of one face leave no fifth in the deck; the wild card makes five of a kind.
+    If myDistinctCards(0).FaceValue = myDistinctCards(1).FaceValue AndAlso myDistinctCards(1).FaceValue = myDistinctCards(2).FaceValue AndAlso myDistinctCards(2).FaceValue = myDistinctCards(3).FaceValue Then ranking = Poker.Rank.FiveOfaKind
 
     'phew, finyl. Now set us back to where we wanted to be, with the joker and so forth
     For x As Integer = 0 To 4

@@ -50,6 +50,10 @@ Namespace Casino.Roulette
                     .Parent = Me
                 End With
 
+                'RouletteResult control: made first, since setting the trackbar below raises its
+                'ValueChanged, which shows the number in this box.
+                m_resultBox = New RouletteResultBox(TableGame.Roulette.Type.European)
+
                 'Selected number
                 With m_tbrNumber
                     .Bounds = New Rectangle(68, 32, 105, 32)
@@ -62,8 +66,6 @@ Namespace Casino.Roulette
                     .Parent = Me
                 End With
 
-                'RouletteResult control
-                m_resultBox = New RouletteResultBox(TableGame.Roulette.Type.European)
                 With m_resultBox
                     .Location = New Point(184, 32)
                     .Parent = Me

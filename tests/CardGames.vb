@@ -215,14 +215,20 @@ Public Class CardGameTests
         Press(game, 8 + 32 * index + 14, 183)
     End Sub
 
-    Private Shared Function Front(ByVal game As Game) As String
+    ''' <summary>
+    ''' The player's front or back hand ("FrontCards", "BackCards") as card names.
+    ''' </summary>
+    Private Shared Function Half(ByVal game As Game, ByVal field As String) As String
         Dim hand As Object = Hands(game, "CardHand")(1)
-        Return String.Join(" ", CType(Member(hand, "FrontCards"), Cards.Deck.Card()).Select(Function(c) c.ToString()))
+        Return String.Join(" ", CType(Member(hand, field), Cards.Deck.Card()).Select(Function(c) c.ToString()))
+    End Function
+
+    Private Shared Function Front(ByVal game As Game) As String
+        Return Half(game, "FrontCards")
     End Function
 
     Private Shared Function Back(ByVal game As Game) As String
-        Dim hand As Object = Hands(game, "CardHand")(1)
-        Return String.Join(" ", CType(Member(hand, "BackCards"), Cards.Deck.Card()).Select(Function(c) c.ToString()))
+        Return Half(game, "BackCards")
     End Function
 
     <Fact>

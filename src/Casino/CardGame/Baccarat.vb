@@ -26,8 +26,8 @@ Public NotInheritable Class Baccarat
 	Public NotInheritable Class Settings
 		Inherits BRARETEC.Casino.CardGame.Settings
 
-		Private _players As Integer = 6
-		Private _pentration As Integer = 16
+		Private _decks As Integer = 6
+		Private _penetration As Integer = 16
 
 		Public Sub New(ByVal tableLimits As Integer)
 			MyBase.New(tableLimits)
@@ -35,19 +35,19 @@ Public NotInheritable Class Baccarat
 
 		Public Property TotalDecks() As Integer
 			Get
-				Return _players
+				Return _decks
 			End Get
 			Set(ByVal Value As Integer)
-				_players = Value
+				_decks = Value
 			End Set
 		End Property
 
 		Public Property Penetration() As Integer
 			Get
-				Return _pentration
+				Return _penetration
 			End Get
 			Set(ByVal Value As Integer)
-				_pentration = Value
+				_penetration = Value
 			End Set
 		End Property
 
@@ -122,13 +122,13 @@ Public NotInheritable Class Baccarat
 	''' The array has four slots, 0 to 3, although HANDS_TOTAL is 3.
 	''' </summary>
 	Private _hand() As BettingHand = New BettingHand(HANDS_TOTAL) {}
-	Private _playerTurnCount As Integer
+	Private _drawingHand As Integer
 	''' <summary>
 	''' Slot 0 sits on the player side and slot 1 on the banker side. Frame 1 marks the winner, 2
 	''' the loser and 0 a tie.
 	''' </summary>
 	Private _labelResult() As Sprite = New Sprite(1) {}
-	Private _c As ControlInvoker = New ControlInvoker(Me)
+	Private _invoker As ControlInvoker = New ControlInvoker(Me)
 
 	Public Sub New(ByVal limits As Integer)
 		Me.New(New Settings(limits))
@@ -489,9 +489,7 @@ Public NotInheritable Class Baccarat
 		Me.ClicksDisabled = True
 		MyBase.BtnClearBets.Visible = False
 		MyBase.BtnDeal.Visible = False
-		MyBase.BtnDeal.Visible = False
 
-		MyBase.Rebet.Clear()
 		MyBase.Rebet.Clear()
 		' The rebet snapshot is keyed by hand index 1 to 3 and taken at deal time.
 		For i As Integer = 1 To 3
@@ -567,7 +565,7 @@ Public NotInheritable Class Baccarat
 		For r As Integer = 1 To 2
 			' Cards go to the player first, then the banker, in two rounds: player, banker,
 			' player, banker.
-			For i As Integer = 1 To 0 Step -1
+			For i As Integer = HAND_PLAYER To HAND_BANKER Step -1
 				_hand(i).CardsToBig()
 				_hand(i).AddCard(False) = MyBase.Deck.Deal
 				setTotalLabel(i)
@@ -580,24 +578,24 @@ Public NotInheritable Class Baccarat
 				End If
 			Next
 		Next
-		' This runs on the worker thread, so UI work is sent through _c.
-		_c.Invoke(New ControlCallback(AddressOf CallInfo), New Object() {""})
+		' This runs on the worker thread, so UI work is sent through _invoker.
+		_invoker.Invoke(New ControlCallback(AddressOf CallInfo), New Object() {""})
 		System.Threading.Thread.Sleep(DELAY_PLAYER_NEXT_TURN)
 		If MyBase.ThreadCloseRequested Then
 			MyBase.ThreadRunning = False
 			Return
 		End If
 
-		_c.Invoke(New ControlCallback(AddressOf threadPlayerOneCard), New Object() {})
+		_invoker.Invoke(New ControlCallback(AddressOf threadPlayerOneCard), New Object() {})
 		MyBase.ThreadRunning = False
 	End Sub
 
 	Private Sub threadBanker()
 		ThreadRunning = True
 
-		' _playerTurnCount picks the target: 1 deals to the player and 0 to the banker.
-		_hand(_playerTurnCount).AddCard(False) = MyBase.Deck.Deal
-		setTotalLabel(_playerTurnCount)
+		' _drawingHand picks the target: 1 deals to the player and 0 to the banker.
+		_hand(_drawingHand).AddCard(False) = MyBase.Deck.Deal
+		setTotalLabel(_drawingHand)
 		If Voices Then
 			System.Threading.Thread.Sleep(DELAY_DEAL)
 		Else
@@ -610,10 +608,10 @@ Public NotInheritable Class Baccarat
 
 		' After the banker's third card the round is over. After the player's third card the
 		' banker must still decide.
-		If _playerTurnCount = 0 Then
-			_c.Invoke(New ControlCallback(AddressOf threadResults), New Object() {})
+		If _drawingHand = HAND_BANKER Then
+			_invoker.Invoke(New ControlCallback(AddressOf threadResults), New Object() {})
 		Else
-			_c.Invoke(New ControlCallback(AddressOf threadBankerOneCard), New Object() {})
+			_invoker.Invoke(New ControlCallback(AddressOf threadBankerOneCard), New Object() {})
 		End If
 
 		MyBase.ThreadRunning = False
@@ -625,7 +623,7 @@ Public NotInheritable Class Baccarat
 
 	Private Sub threadPlayerOneCard(ByVal parms() As Object)
 		' This must be set before threadBanker starts so its card goes to the player.
-		_playerTurnCount = 1
+		_drawingHand = HAND_PLAYER
 
 		' A banker total of 8 or 9 on two cards ends the round with no draws.
 		If _hand(HAND_BANKER).TotalPoint = 8 _
@@ -655,7 +653,7 @@ Public NotInheritable Class Baccarat
 
 	Private Sub threadBankerOneCard(ByVal parms() As Object)
 		' This makes a banker draw go to the banker and then on to the results.
-		_playerTurnCount = 0
+		_drawingHand = HAND_BANKER
 
 		' A natural 8 or 9 on either side stops all drawing.
 		If _hand(HAND_BANKER).TotalPoint >= 8 _
@@ -728,14 +726,14 @@ Public NotInheritable Class Baccarat
 	Private Sub threadResults(ByVal parms() As Object)
 		MyBase.Info("")
 
-		Dim loose As Double
+		Dim lost As Double
 		' Slots 0 to 2 map to hands 1 to 3. A value of 1 means won, -1 means lost and 0 means the
 		' stake is returned.
-		Dim player(2) As Integer
+		Dim outcome(2) As Integer
 		Dim returned As Double
 		Dim win As Double
 		For i As Integer = 0 To 2
-			player(i) = -1
+			outcome(i) = -1
 		Next
 
 		If _hand(HAND_BANKER).TotalPoint < _hand(HAND_PLAYER).TotalPoint Then
@@ -749,7 +747,7 @@ Public NotInheritable Class Baccarat
 				win = _hand(HAND_PLAYER).Bet	' winnings
 				MyBase.Bank = MyBase.Bank + _hand(HAND_PLAYER).Bet	' return bet
 			End If
-			player(0) = 1
+			outcome(0) = 1
 
 		ElseIf _hand(HAND_BANKER).TotalPoint > _hand(HAND_PLAYER).TotalPoint Then
 
@@ -765,7 +763,7 @@ Public NotInheritable Class Baccarat
 				' return bet
 				MyBase.Bank = MyBase.Bank + _hand(2).Bet
 			End If
-			player(1) = 1
+			outcome(1) = 1
 		Else
 
 			_labelResult(0).Index = 0
@@ -778,20 +776,20 @@ Public NotInheritable Class Baccarat
 				win = _hand(3).Bet * 8	' winnings
 				MyBase.Bank = MyBase.Bank + _hand(3).Bet	' return bet
 			End If
-			player(2) = 1
+			outcome(2) = 1
 			' On a tie the player and banker bets are neither won nor lost.
-			player(1) = 0
-			player(0) = 0
+			outcome(1) = 0
+			outcome(0) = 0
 		End If
 
 		For i As Integer = 0 To 2
 			If _hand(i + 1).Bet > 0 Then
-				If player(i) = 1 Then
+				If outcome(i) = 1 Then
 					' Frame 2 marks a winning chip. Win holds only the profit, and the stake
-					' itself went to BankRoll above.
+					' itself went to Bank above.
 					_hand(i + 1).Chips(0).Index = 2
-				ElseIf player(i) = -1 Then
-					loose = loose + _hand(i + 1).Bet
+				ElseIf outcome(i) = -1 Then
+					lost = lost + _hand(i + 1).Bet
 					' Only lost bets are cleared here. Winning and returned bets stay on the table
 					' until NewGameClicked resets them.
 					_hand(i + 1).Bet = 0
@@ -805,21 +803,21 @@ Public NotInheritable Class Baccarat
 		If returned > 0 Then
 			s = "Return :$" & returned.ToString("N2")
 
-			If win > 0 And loose > 0 Then
-				MyBase.Result = New String() {"Win: $" & win.ToString("N2") & " lose: $" & loose.ToString("N2"), s}
+			If win > 0 And lost > 0 Then
+				MyBase.Result = New String() {"Win: $" & win.ToString("N2") & " lose: $" & lost.ToString("N2"), s}
 			ElseIf win > 0 Then
 				MyBase.Result = New String() {"Win: $" & win.ToString("N2"), s}
 			Else
-				MyBase.Result = New String() {"Lose: $" & loose.ToString("N2"), s}
+				MyBase.Result = New String() {"Lose: $" & lost.ToString("N2"), s}
 			End If
 
 		Else
-			If win > 0 And loose > 0 Then
-				MyBase.Result = New String() {"Win: $" & win.ToString("N2"), "Lose: $" & loose.ToString("N2")}
+			If win > 0 And lost > 0 Then
+				MyBase.Result = New String() {"Win: $" & win.ToString("N2"), "Lose: $" & lost.ToString("N2")}
 			ElseIf win > 0 Then
 				MyBase.Result = New String() {"Win: $" & win.ToString("N2")}
 			Else
-				MyBase.Result = New String() {"Lose: $" & loose.ToString("N2")}
+				MyBase.Result = New String() {"Lose: $" & lost.ToString("N2")}
 			End If
 		End If
 

@@ -332,7 +332,6 @@ Namespace Casino.CardGame
         Private Sub BtnDeal_Clicked() Handles MyBase.ButtonDeal_Clicked
             BtnClearBets.Visible = False
             BtnDeal.Visible = False
-            BtnDeal.Visible = False
 
             Rebet.Clear()
             ' The ante is stored under key 1, which btnRebet_Clicked reads back to place the same

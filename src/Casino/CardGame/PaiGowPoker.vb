@@ -5,11 +5,11 @@ Namespace Casino.CardGame
 
 		Private WithEvents btnHouseWay As CGButton, btnDone As CGButton
 		Private GameSettings As Settings
-		Private Cursor As ClickState
+		Private Press As ClickState
 		Private CardHand(1) As PaiGowPokerHand
 		Private GotHouseWay As Boolean
 		Private ResultsBMP As Bitmap
-		Private ResultWinLoseDraw As Sprite, ResultHouseWay As Sprite
+		Private ResultFront As Sprite, ResultBack As Sprite
 		''' <summary>
 		''' Highest first, with the ace on top. The joker is not listed, so loops over this order
 		''' never take it out of its queue.
@@ -69,12 +69,12 @@ Namespace Casino.CardGame
 			End With
 
 			Me.ResultsBMP = CType(RM.GetObject("CaribbeanPokerResultLabels.png"), Bitmap)
-			Me.ResultWinLoseDraw = New Sprite(Me.ResultsBMP, 3, 1, Me)
-			Me.ResultWinLoseDraw.Visible = False
-			Me.ResultWinLoseDraw.Location = New Point(90, 137)
-			Me.ResultHouseWay = New Sprite(Me.ResultsBMP, 3, 1, Me)
-			Me.ResultHouseWay.Visible = False
-			Me.ResultHouseWay.Location = New Point(90, 187)
+			Me.ResultFront = New Sprite(Me.ResultsBMP, 3, 1, Me)
+			Me.ResultFront.Visible = False
+			Me.ResultFront.Location = New Point(90, 137)
+			Me.ResultBack = New Sprite(Me.ResultsBMP, 3, 1, Me)
+			Me.ResultBack.Visible = False
+			Me.ResultBack.Location = New Point(90, 187)
 
 			' One deck plus one joker.
 			Me.Deck = New Cards.Deck(1)
@@ -95,10 +95,8 @@ Namespace Casino.CardGame
 			' splitting them.
 			If Not Me.BtnDeal.Visible AndAlso Not Me.BtnRebet.Visible Then
 				' Setting the hands.
-				Dim retcur As Rectangle
 				For I As Integer = 0 To 6
-					retcur = Me.CardHand(1).Cards(I).Bounds
-					If retcur.Contains(e.X, e.Y) Then
+					If Me.CardHand(1).Cards(I).Bounds.Contains(e.X, e.Y) Then
 						' Validate.
 						If Me.ValidateHouseWay(I) Then
 							Me.CardHand(1).CardMove(I)
@@ -121,27 +119,26 @@ Namespace Casino.CardGame
 				Next
 			Else
 				' Betting.
-				Dim ret As Rectangle = Me.CardHand(1).BetRegion
-				If ret.Contains(e.X, e.Y) Then
-					Me.Cursor.Clicked = True
-					Me.Cursor.Hand = 1
+				If Me.CardHand(1).BetRegion.Contains(e.X, e.Y) Then
+					Me.Press.Clicked = True
+					Me.Press.Hand = 1
 				End If
 
-				If Not Me.Cursor.Clicked Then
+				If Not Me.Press.Clicked Then
 					Me.Info("Min: $" & Me.BetTotalMin & ", Max: $" & Me.BetTotalMax.ToString("N0"))
 				Else
-					If Me.CardHand(Me.Cursor.Hand).Bet > 0 OrElse Me.Bet > 0 Then
-						If Me.CardHand(Me.Cursor.Hand).Bet > 0 Then
-							Me.ChipPlaceHolder.Index = Me.CardHand(Me.Cursor.Hand).Chips(0).Index
+					If Me.CardHand(Me.Press.Hand).Bet > 0 OrElse Me.Bet > 0 Then
+						If Me.CardHand(Me.Press.Hand).Bet > 0 Then
+							Me.ChipPlaceHolder.Index = Me.CardHand(Me.Press.Hand).Chips(0).Index
 						Else
 							Me.ChipPlaceHolder.Index = 0
 						End If
-						Me.ChipPlaceHolder.Location = Me.CardHand(Me.Cursor.Hand).ChipsLocation(0)
+						Me.ChipPlaceHolder.Location = Me.CardHand(Me.Press.Hand).ChipsLocation(0)
 						Me.ChipPlaceHolder.Visible = True
 					End If
 
 					' Display bet or hand text info.
-					Me.Info(Me.CardHand(Me.Cursor.Hand).Text)
+					Me.Info(Me.CardHand(Me.Press.Hand).Text)
 
 				End If
 
@@ -151,38 +148,38 @@ Namespace Casino.CardGame
 
 		Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
 
-			If Not Me.Cursor.Clicked Then
+			If Not Me.Press.Clicked Then
 				Exit Sub
 			End If
 			If Not Me.BtnDeal.Visible AndAlso Not Me.BtnRebet.Visible Then
-				If Me.Cursor.WithinBounds Then
-					If Not Me.CardHand(Me.Cursor.Hand).Contains(e.X, e.Y) Then
-						Me.Cursor.WithinBounds = False
+				If Me.Press.WithinBounds Then
+					If Not Me.CardHand(Me.Press.Hand).Contains(e.X, e.Y) Then
+						Me.Press.WithinBounds = False
 					End If
 				Else
-					If Me.CardHand(Me.Cursor.Hand).Contains(e.X, e.Y) Then
-						Me.Cursor.WithinBounds = True
+					If Me.CardHand(Me.Press.Hand).Contains(e.X, e.Y) Then
+						Me.Press.WithinBounds = True
 						If Me.BtnNewGame.Visible Then
-							Me.Info(Me.CardHand(Me.Cursor.Hand).Result)
+							Me.Info(Me.CardHand(Me.Press.Hand).Result)
 						Else
-							Me.Info("Bet: $" & Me.CardHand(Me.Cursor.Hand).Bet)
+							Me.Info("Bet: $" & Me.CardHand(Me.Press.Hand).Bet)
 						End If
 					End If
 				End If
 			Else
 				' Betting
-				If Me.Cursor.WithinBounds Then
-					If Not Me.CardHand(Me.Cursor.Hand).BetRegion.Contains(e.X, e.Y) Then
-						Me.Cursor.WithinBounds = False
+				If Me.Press.WithinBounds Then
+					If Not Me.CardHand(Me.Press.Hand).BetRegion.Contains(e.X, e.Y) Then
+						Me.Press.WithinBounds = False
 						If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Index = 2
 					End If
 				Else
-					If Me.CardHand(Me.Cursor.Hand).BetRegion.Contains(e.X, e.Y) Then
-						Me.Cursor.WithinBounds = True
-						' Toggle chiphand.
+					If Me.CardHand(Me.Press.Hand).BetRegion.Contains(e.X, e.Y) Then
+						Me.Press.WithinBounds = True
+						' Toggle the chip placeholder.
 						If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Index = 2
-						If Me.CardHand(Me.Cursor.Hand).Bet > 0 Then
-							Me.ChipPlaceHolder.Index = Me.CardHand(Me.Cursor.Hand).Chips(0).Index
+						If Me.CardHand(Me.Press.Hand).Bet > 0 Then
+							Me.ChipPlaceHolder.Index = Me.CardHand(Me.Press.Hand).Chips(0).Index
 						Else
 							Me.ChipPlaceHolder.Index = 0
 						End If
@@ -196,7 +193,7 @@ Namespace Casino.CardGame
 
 		Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
 
-			If Not Me.Cursor.Clicked Then
+			If Not Me.Press.Clicked Then
 				Exit Sub
 			End If
 			If Me.ChipPlaceHolder.Visible Then Me.ChipPlaceHolder.Visible = False
@@ -205,14 +202,14 @@ Namespace Casino.CardGame
 				If Me.BtnNewGame.Visible Then
 					Me.Info(Me.Result)
 				Else
-					If Me.Cursor.WithinBounds Then Me.Info("")
+					If Me.Press.WithinBounds Then Me.Info("")
 				End If
-			ElseIf Me.Cursor.WithinBounds Then
+			ElseIf Me.Press.WithinBounds Then
 				Dim temp As Integer
-				If Me.RemoveChip AndAlso (Me.CardHand(Me.Cursor.Hand).Bet > 0) Then
+				If Me.RemoveChip AndAlso (Me.CardHand(Me.Press.Hand).Bet > 0) Then
 					Me.SoundPlayChip()
 
-					With Me.CardHand(Me.Cursor.Hand)
+					With Me.CardHand(Me.Press.Hand)
 						If Me.RemoveAllChips Then
 							temp = .Bet
 						Else
@@ -241,7 +238,7 @@ Namespace Casino.CardGame
 				Else
 					If Me.Bet <> 0 Then
 
-						With Me.CardHand(Me.Cursor.Hand)
+						With Me.CardHand(Me.Press.Hand)
 							If .Bet = Me.BetTotalMax Then
 								Me.SoundPlayDisabled()
 							Else
@@ -287,7 +284,7 @@ Namespace Casino.CardGame
 
 			End If
 
-			Me.Cursor.Clicked = False
+			Me.Press.Clicked = False
 
 		End Sub
 
@@ -452,7 +449,7 @@ Namespace Casino.CardGame
 		''' <summary>
 		''' Turns the dealer's seven cards over one by one, then settles the round on the UI thread.
 		''' </summary>
-		Private Sub ThdRunDiscardAndDeal()
+		Private Sub ThdRunRevealDealer()
 			Me.ThreadRunning = True
 			Dim delay As Integer = 125
 			For I As Integer = 0 To 6
@@ -495,7 +492,7 @@ Namespace Casino.CardGame
 			Me.ThreadRunning = False
 		End Sub
 
-		Private Sub EnableHouseWaySwitching(ByVal pa() As Object)
+		Private Sub EnableHouseWaySwitching(ByVal parms() As Object)
 			Me.ClicksDisabled = False
 			Me.btnHouseWay.Enabled = True
 			Me.btnHouseWay.Visible = True
@@ -508,21 +505,21 @@ Namespace Casino.CardGame
 		''' the dealer. Rankings compare by enum order and then card by card, so both hands must be
 		''' ordered highest first.
 		''' </summary>
-		Private Sub ShowBackHandResults(ByVal pa() As Object)
+		Private Sub ShowBackHandResults(ByVal parms() As Object)
 			Me.Info("")
 
 			' Check win\lose.
-			Dim winValue As Single
+			Dim lost As Single
 			' Win amount.
-			Dim CB_Amount As Double
+			Dim winAmount As Double
 			' Returned stake.
-			Dim CH_Amount As Double
+			Dim returned As Double
 			' Hands won.
 			Dim BankerWon As Integer, PlayerWon As Integer
 			Dim compared As Integer
 			If CardHand(1).FrontRanking > CardHand(0).FrontRanking Then
 				PlayerWon += 1
-				Me.ResultWinLoseDraw.Index = 1
+				Me.ResultFront.Index = 1
 			Else
 				If CardHand(1).FrontRanking = CardHand(0).FrontRanking Then
 					Dim resolved As Boolean = False
@@ -531,28 +528,28 @@ Namespace Casino.CardGame
 						If compared = 1 Then
 							resolved = True
 							PlayerWon += 1
-							Me.ResultWinLoseDraw.Index = 1
+							Me.ResultFront.Index = 1
 							Exit For
 						ElseIf compared = -1 Then
 							resolved = True
 							BankerWon += 1
-							Me.ResultWinLoseDraw.Index = 2
+							Me.ResultFront.Index = 2
 							Exit For
 						End If
 					Next
 					If Not resolved Then
 						BankerWon += 1
-						Me.ResultWinLoseDraw.Index = 2
+						Me.ResultFront.Index = 2
 					End If
 				Else
 					BankerWon += 1
-					Me.ResultWinLoseDraw.Index = 2
+					Me.ResultFront.Index = 2
 				End If
 			End If
 
 			If CardHand(1).BackRanking > CardHand(0).BackRanking Then
 				PlayerWon += 1
-				Me.ResultHouseWay.Index = 1
+				Me.ResultBack.Index = 1
 			Else
 				If CardHand(1).BackRanking = CardHand(0).BackRanking Then
 					Dim resolved As Boolean = False
@@ -561,44 +558,44 @@ Namespace Casino.CardGame
 						If compared = 1 Then
 							resolved = True
 							PlayerWon += 1
-							Me.ResultHouseWay.Index = 1
+							Me.ResultBack.Index = 1
 							Exit For
 						ElseIf compared = -1 Then
 							resolved = True
 							BankerWon += 1
-							Me.ResultHouseWay.Index = 2
+							Me.ResultBack.Index = 2
 							Exit For
 						End If
 					Next
 					If Not resolved Then
 						BankerWon += 1
-						ResultHouseWay.Index = 2
+						ResultBack.Index = 2
 					End If
 				Else
 					BankerWon += 1
-					ResultHouseWay.Index = 2
+					ResultBack.Index = 2
 				End If
 			End If
 
-			Me.ResultWinLoseDraw.Visible = True
-			Me.ResultHouseWay.Visible = True
+			Me.ResultFront.Visible = True
+			Me.ResultBack.Visible = True
 			If PlayerWon = 2 Then
 				' Player win.
-				CB_Amount = CardHand(1).Bet * 0.95F
-				CH_Amount = CardHand(1).Bet
-				Me.Result = New String() {"Win: $" & CB_Amount.ToString("N2")}
+				winAmount = CardHand(1).Bet * 0.95F
+				returned = CardHand(1).Bet
+				Me.Result = New String() {"Win: $" & winAmount.ToString("N2")}
 				' Wins lights.
 				CardHand(1).Chips(0).Index = 2
 				Me.VoicePlay("vYouWin", False)
 			ElseIf BankerWon = 2 Then
 				' The stake does not go back to the bank, and the bet is cleared.
-				winValue = CardHand(1).Bet
-				Me.Result = New String() {"Lose: $" & winValue.ToString("N2")}
+				lost = CardHand(1).Bet
+				Me.Result = New String() {"Lose: $" & lost.ToString("N2")}
 				CardHand(1).Bet = 0
 				Me.VoicePlay("vDealerWins", False)
 			Else
 				' One hand each is a push, so only the stake comes back.
-				CH_Amount = CardHand(1).Bet
+				returned = CardHand(1).Bet
 				Me.Result = New String() {"Push"}
 				Me.VoicePlay("vPush", False)
 			End If
@@ -606,15 +603,15 @@ Namespace Casino.CardGame
 			Me.Info(Me.Result)
 
 			Me.BtnNewGame.Visible = True
-			Me.Bank += (CB_Amount + CH_Amount)
+			Me.Bank += (winAmount + returned)
 
 		End Sub
 
 		Private Sub BtnNewGame_Clicked() Handles MyBase.ButtonNewGame_Clicked
 			Me.ClicksDisabled = False
 			Me.GotHouseWay = False
-			Me.ResultWinLoseDraw.Visible = False
-			Me.ResultHouseWay.Visible = False
+			Me.ResultFront.Visible = False
+			Me.ResultBack.Visible = False
 			Me.CardHand(0).Reset()
 			Me.CardHand(1).Reset()
 			Me.Shuffle(0)
@@ -683,7 +680,7 @@ Namespace Casino.CardGame
 				Loop Until (cardIndex = 0)
 			End If
 
-			Me.Thread = New System.Threading.Thread(AddressOf ThdRunDiscardAndDeal)
+			Me.Thread = New System.Threading.Thread(AddressOf ThdRunRevealDealer)
 			Me.Thread.Start()
 
 		End Sub
@@ -702,7 +699,7 @@ Namespace Casino.CardGame
 
 		End Sub
 
-		Private Sub ArrangeDealerHand(ByVal pa() As Object)
+		Private Sub ArrangeDealerHand(ByVal parms() As Object)
 			Me.ProgramHouseWay(0)
 		End Sub
 
@@ -713,7 +710,7 @@ Namespace Casino.CardGame
 		Private Sub ProgramHouseWay(ByVal handNo As Integer)
 			' Group the cards by face value.
 			Dim faceValuesOrdered() As Cards.Deck.Card = Me.CardHand(handNo).ToArray
-			Dim returnBoolean As Boolean
+			Dim handSet As Boolean
 
 			' Queues are indexed by face value: aces at 1, kings at 13, the joker at 14.
 			Dim totalFaceValues(14) As Queue
@@ -726,80 +723,80 @@ Namespace Casino.CardGame
 			Next
 
 			' Check for the highest ranks.
-			returnBoolean = False
+			handSet = False
 			' Checks run from the strongest pattern down and stop at the first that sets the hand.
 			' A check that returns False leaves the queues as it found them, because the next
 			' check reads the same queues.
-			If Not returnBoolean Then
-				returnBoolean = HandPokerCheckFive(totalFaceValues, handNo)
+			If Not handSet Then
+				handSet = HandPokerCheckFive(totalFaceValues, handNo)
 			End If
-			If Not returnBoolean Then
-				returnBoolean = HandPokerCheckFour(totalFaceValues, handNo)
+			If Not handSet Then
+				handSet = HandPokerCheckFour(totalFaceValues, handNo)
 			End If
-			If Not returnBoolean Then
-				returnBoolean = HandPokerCheckThree(totalFaceValues, handNo)
+			If Not handSet Then
+				handSet = HandPokerCheckThree(totalFaceValues, handNo)
 			End If
-			If Not returnBoolean Then
-				returnBoolean = HandTwoPair(totalFaceValues, handNo)
+			If Not handSet Then
+				handSet = HandTwoPair(totalFaceValues, handNo)
 			End If
-			If Not returnBoolean Then
-				returnBoolean = hIsFlush(totalFaceValues, handNo)
-				If returnBoolean Then
+			If Not handSet Then
+				handSet = hIsFlush(totalFaceValues, handNo)
+				If handSet Then
 					' Use the straight instead only if it leaves a higher front hand.
-					Dim tfv(1) As Cards.Deck.Card
-					Dim cb(4) As Cards.Deck.Card
-					Me.CardHand(handNo).FrontCards.CopyTo(tfv, 0)
-					Me.CardHand(handNo).BackCards.CopyTo(cb, 0)
-					Dim TEMP_FR As Cards.Poker.Rank = Me.CardHand(handNo).FrontRanking
-					Dim TEMP_BR As Cards.Poker.Rank = Me.CardHand(handNo).BackRanking
+					Dim savedFront(1) As Cards.Deck.Card
+					Dim savedBack(4) As Cards.Deck.Card
+					Me.CardHand(handNo).FrontCards.CopyTo(savedFront, 0)
+					Me.CardHand(handNo).BackCards.CopyTo(savedBack, 0)
+					Dim savedFrontRanking As Cards.Poker.Rank = Me.CardHand(handNo).FrontRanking
+					Dim savedBackRanking As Cards.Poker.Rank = Me.CardHand(handNo).BackRanking
 					' JokerCardFace is saved as well, because hIsStraight overwrites it when the
 					' joker is present.
-					Dim TEMP_JC As Cards.Deck.Card = Me.CardHand(handNo).JokerCardFace
+					Dim savedJokerFace As Cards.Deck.Card = Me.CardHand(handNo).JokerCardFace
 
 					' Front Hand.
 					If Me.hIsStraight(totalFaceValues, handNo) Then
-						If CardCompare(tfv(0), Me.CardHand(handNo).FrontCards(0)) > 0 Then
-							returnBoolean = False
-						ElseIf CardCompare(tfv(0), Me.CardHand(handNo).FrontCards(0)) = 0 AndAlso CardCompare(tfv(1), Me.CardHand(handNo).FrontCards(1)) >= 0 Then
-							returnBoolean = False
+						If CardCompare(savedFront(0), Me.CardHand(handNo).FrontCards(0)) > 0 Then
+							handSet = False
+						ElseIf CardCompare(savedFront(0), Me.CardHand(handNo).FrontCards(0)) = 0 AndAlso CardCompare(savedFront(1), Me.CardHand(handNo).FrontCards(1)) >= 0 Then
+							handSet = False
 						End If
 					End If
 					' The straight is kept only when its front hand strictly beats the flush's
 					' front; when the fronts are equal, the flush wins.
-					If Not returnBoolean Then
-						tfv.CopyTo(Me.CardHand(handNo).FrontCards, 0)
-						cb.CopyTo(Me.CardHand(handNo).BackCards, 0)
-						Me.CardHand(handNo).FrontRanking = TEMP_FR
-						Me.CardHand(handNo).BackRanking = TEMP_BR
-						Me.CardHand(handNo).JokerCardFace = TEMP_JC
+					If Not handSet Then
+						savedFront.CopyTo(Me.CardHand(handNo).FrontCards, 0)
+						savedBack.CopyTo(Me.CardHand(handNo).BackCards, 0)
+						Me.CardHand(handNo).FrontRanking = savedFrontRanking
+						Me.CardHand(handNo).BackRanking = savedBackRanking
+						Me.CardHand(handNo).JokerCardFace = savedJokerFace
 					End If
 					' A hand is set either way, so the plain straight check below is skipped.
-					returnBoolean = True
+					handSet = True
 				End If
 			End If
-			If Not returnBoolean Then
-				returnBoolean = Me.hIsStraight(totalFaceValues, handNo)
+			If Not handSet Then
+				handSet = Me.hIsStraight(totalFaceValues, handNo)
 			End If
 
-			If Not returnBoolean Then
+			If Not handSet Then
 				' HandOnePair always sets the hand and also covers the no-pair case, so every path
 				' ends with both halves filled.
-				returnBoolean = HandOnePair(totalFaceValues, handNo)
+				handSet = HandOnePair(totalFaceValues, handNo)
 			End If
 
 			' CardMove toggles a card between the row and the front slots, so this needs both
 			' front slots empty. BtnHouseWay_Click empties them first.
 			If handNo = 1 Then
-				Dim carddWasD As Cards.Deck.Card, cnt As Integer
+				Dim card As Cards.Deck.Card, cnt As Integer
 				' Move the front hand cards of the player.
 				With Me.CardHand(1)
 					For cnt = 0 To 6
-						carddWasD = Me.CardHand(1).Cards(cnt)
-						If carddWasD.IsSameAs(.FrontCards(0)) Then
+						card = Me.CardHand(1).Cards(cnt)
+						If card.IsSameAs(.FrontCards(0)) Then
 							Me.CardHand(1).CardMove(cnt)
 						Else
-							carddWasD = Me.CardHand(1).Cards(cnt)
-							If carddWasD.IsSameAs(.FrontCards(1)) Then
+							card = Me.CardHand(1).Cards(cnt)
+							If card.IsSameAs(.FrontCards(1)) Then
 								Me.CardHand(1).CardMove(cnt)
 							End If
 						End If
@@ -808,22 +805,22 @@ Namespace Casino.CardGame
 			Else
 				' The dealer's Cards are rewritten in split order: the back hand in layout slots
 				' 0–4 and the front pair in slots 5 and 6.
-				Dim newPnt As Point, carddWasD As Cards.Deck.Card
+				Dim newPnt As Point, card As Cards.Deck.Card
 				With Me.CardHand(0)
 					For cardCnt As Integer = 0 To 4
-						carddWasD = .BackCards(cardCnt)
+						card = .BackCards(cardCnt)
 						newPnt = New Point(.CardLocationsBig(cardCnt).X + .Location.X, .CardLocationsBig(cardCnt).Y + .Location.Y)
-						carddWasD.Location = newPnt
-						.Cards(cardCnt) = carddWasD
+						card.Location = newPnt
+						.Cards(cardCnt) = card
 					Next
-					carddWasD = .FrontCards(0)
+					card = .FrontCards(0)
 					newPnt = New Point(.CardLocationsBig(5).X + .Location.X, .CardLocationsBig(5).Y + .Location.Y)
-					carddWasD.Location = newPnt
-					.Cards(5) = carddWasD
-					carddWasD = .FrontCards(1)
+					card.Location = newPnt
+					.Cards(5) = card
+					card = .FrontCards(1)
 					newPnt = New Point(.CardLocationsBig(6).X + .Location.X, .CardLocationsBig(6).Y + .Location.Y)
-					carddWasD.Location = newPnt
-					.Cards(6) = carddWasD
+					card.Location = newPnt
+					.Cards(6) = card
 				End With
 			End If
 		End Sub
@@ -957,7 +954,7 @@ Namespace Casino.CardGame
 		Private Function HandPokerCheckFour(ByVal totals() As Queue, ByVal handNo As Integer) As Boolean
 			Dim fourOfaKind(3) As Cards.Deck.Card
 			If Not CardQueuePoker(totals, 4, fourOfaKind) Then Return False
-			Dim blnUase As Boolean
+			Dim handSet As Boolean
 
 			' Four of a kind with three of a kind.
 			Dim threeOfaKind(2) As Cards.Deck.Card
@@ -969,7 +966,7 @@ Namespace Casino.CardGame
 					.BackRanking = Cards.Poker.Rank.FourOfaKind
 					.FrontRanking = Cards.Poker.Rank.ThreeOfaKind
 				End With
-				blnUase = True
+				handSet = True
 			Else
 				Dim onePair(1) As Cards.Deck.Card
 				' Four of a kind with a pair: pair in front.
@@ -981,7 +978,7 @@ Namespace Casino.CardGame
 						.BackRanking = Cards.Poker.Rank.FourOfaKind
 						.FrontRanking = Cards.Poker.Rank.OnePair
 					End With
-					blnUase = True
+					handSet = True
 				Else
 					' No pairs: keep the four of a kind together or split it into two pairs.
 					Dim totalCards() As Cards.Deck.Card = IncrementQueueAllCards(totals)
@@ -1015,11 +1012,11 @@ Namespace Casino.CardGame
 							.FrontRanking = Cards.Poker.Rank.OnePair
 						End If
 					End With
-					blnUase = True
+					handSet = True
 				End If
 			End If
 
-			Return blnUase
+			Return handSet
 		End Function
 
 		''' <summary>
@@ -1034,8 +1031,6 @@ Namespace Casino.CardGame
 			If Me.CardQueuePoker(totals, 3, threeOfaKind2) Then
 				With Me.CardHand(handNo)
 					' Two three of a kinds: a pair from the higher one goes in front.
-					Dim w As Integer = 1
-					Dim w2 As Integer = 0
 					If threeOfaKind(0).FaceValue = FaceValue.Ace OrElse threeOfaKind(0).FaceValue > threeOfaKind2(0).FaceValue Then
 						Array.Copy(threeOfaKind, 0, .FrontCards, 0, 2)
 						threeOfaKind2.CopyTo(.BackCards, 0)
@@ -1058,8 +1053,8 @@ Namespace Casino.CardGame
 				' CardQueuePoker returns the highest group first, so twoPair(0) is always the
 				' higher pair.
 				If CardQueuePoker(totals, 2, twoPair(0)) Then
-					Dim usingA As Boolean = CardQueuePoker(totals, 2, twoPair(1))
-					If usingA Then
+					Dim secondPair As Boolean = CardQueuePoker(totals, 2, twoPair(1))
+					If secondPair Then
 						' Three of a kind and two pairs: the higher pair goes in front.
 						With Me.CardHand(handNo)
 							threeOfaKind.CopyTo(.BackCards, 0)
@@ -1126,12 +1121,12 @@ Namespace Casino.CardGame
 			' Look for up to three pairs.
 			Dim twoCards(2)() As Cards.Deck.Card
 			Dim count As Integer = 0
-			Dim total1 As Integer
+			Dim pairScore As Integer
 
-			For I4 As Integer = 0 To 2
-				twoCards(I4) = New Cards.Deck.Card(1) {}
+			For I As Integer = 0 To 2
+				twoCards(I) = New Cards.Deck.Card(1) {}
 
-				If Not (Me.CardQueuePoker(totals, 2, twoCards(I4))) Then
+				If Not (Me.CardQueuePoker(totals, 2, twoCards(I))) Then
 					Exit For
 				End If
 				count += 1
@@ -1140,8 +1135,8 @@ Namespace Casino.CardGame
 			If (count <= 1) Then
 				If (count = 1) Then
 					' Put the single pair back.
-					For I5 As Integer = 0 To 1
-						totals(CType(twoCards(0)(I5).FaceValue, Integer)).Enqueue(twoCards(0)(I5))
+					For I As Integer = 0 To 1
+						totals(twoCards(0)(I).FaceValue).Enqueue(twoCards(0)(I))
 					Next
 				End If
 
@@ -1158,14 +1153,14 @@ Namespace Casino.CardGame
 				End With
 			Else
 				' Two pairs: score them as low (1), medium (4) or high (8).
-				For I1 As Integer = 0 To 1
-					Select Case twoCards(I1)(0).FaceValue
+				For I As Integer = 0 To 1
+					Select Case twoCards(I)(0).FaceValue
 						Case FaceValue.Two To FaceValue.Six
-							total1 += 1
+							pairScore += 1
 						Case FaceValue.Seven To FaceValue.Ten
-							total1 += 4
+							pairScore += 4
 						Case Else
-							total1 += 8
+							pairScore += 8
 					End Select
 				Next
 
@@ -1177,7 +1172,7 @@ Namespace Casino.CardGame
 				If twoCards(0)(1).FaceValue = FaceValue.Ace Then
 					splitPairs = True
 				Else
-					Select Case total1
+					Select Case pairScore
 						Case 2, 5 ' Two low pairs, or a low and a medium pair.
 							' Low pairs stay together only with a king, an ace or the joker as the
 							' highest leftover, rest(0).
@@ -1303,7 +1298,6 @@ Namespace Casino.CardGame
 				jokerFree = hasJoker
 				If totalFaceValues(14).Count = 1 Then
 					' Decide which face value the joker takes.
-					run = 0
 					jokerCard = CType(totalFaceValues(14).Dequeue, Cards.Deck.Card)
 					jokerFace = New Cards.Deck.Card(Suit.Spades, FaceValue.Ace)
 					run = 1
@@ -1321,7 +1315,7 @@ Namespace Casino.CardGame
 						End If
 					Next
 					If run < 5 Then
-						jokerFace = New Cards.Deck.Card(Suit.Spades, DirectCast([Enum].ToObject(GetType(FaceValue), jokerGap), FaceValue))
+						jokerFace = New Cards.Deck.Card(Suit.Spades, CType(jokerGap, FaceValue))
 						Me.CardHand(handNo).JokerCardFace = jokerFace
 					Else
 						Me.CardHand(handNo).JokerCardFace = New Cards.Deck.Card(Suit.Spades, FaceValue.Ace)
@@ -1464,7 +1458,7 @@ PutJokerBack:
 			Dim suitFound As Boolean = False
 			Dim bestSuit As Suit
 			Dim suitRef() As ArrayList
-			Dim totals_1() As Queue = Me.CopyTotalFaceValues(totals)
+			Dim totalsCopy() As Queue = Me.CopyTotalFaceValues(totals)
 			suitRef = New ArrayList(3) {}
 			For I As Integer = 0 To 3
 				suitRef(I) = New ArrayList
@@ -1472,8 +1466,8 @@ PutJokerBack:
 
 			' Sort the cards by suit, highest first (the joker stays in its queue).
 			For Each value As Integer In Me.FaceValueOrder
-				While totals_1(value).Count > 0
-					hd = CType(totals_1(value).Dequeue, Cards.Deck.Card)
+				While totalsCopy(value).Count > 0
+					hd = CType(totalsCopy(value).Dequeue, Cards.Deck.Card)
 					suitRef(hd.Suit).Add(hd)
 				End While
 			Next
@@ -1481,7 +1475,7 @@ PutJokerBack:
 			For bestSuit = Suit.Spades To Suit.Clubs
 				' A suit qualifies with five cards, or with four when the joker is there to
 				' complete it.
-				If (suitRef(bestSuit).Count = 4 AndAlso totals_1(14).Count = 1) OrElse suitRef(bestSuit).Count >= 5 Then
+				If (suitRef(bestSuit).Count = 4 AndAlso totalsCopy(14).Count = 1) OrElse suitRef(bestSuit).Count >= 5 Then
 					suitFound = True
 					Exit For
 				End If
@@ -1490,25 +1484,24 @@ PutJokerBack:
 			If Not suitFound Then
 				Return False
 			Else
-				If totals_1(14).Count = 1 Then
+				If totalsCopy(14).Count = 1 Then
 					' Try the joker as each face value missing from the suit, then as an ace of another suit.
 					Dim valuesOrder As New ArrayList
 					For I As Integer = 0 To (Me.FaceValueOrder.Length - 1)
-						valuesOrder.Add(DirectCast([Enum].ToObject(GetType(FaceValue), Me.FaceValueOrder(I)), FaceValue))
+						valuesOrder.Add(CType(Me.FaceValueOrder(I), FaceValue))
 					Next
 					For I As Integer = 0 To (suitRef(bestSuit).Count - 1)
 						valuesOrder.Remove(CType(suitRef(bestSuit)(I), Cards.Deck.Card).FaceValue)
 					Next
 					valuesOrder.Add(0)
 
-					totals_1 = Nothing
-					totals_1 = Me.CopyTotalFaceValues(totals)
-					Dim jokerCard As Cards.Deck.Card = CType(totals_1(14).Dequeue, Cards.Deck.Card)
+					totalsCopy = Me.CopyTotalFaceValues(totals)
+					Dim jokerCard As Cards.Deck.Card = CType(totalsCopy(14).Dequeue, Cards.Deck.Card)
 					Dim jokerSuit As Suit = bestSuit
 					' The first candidate sets the baseline that the loop below must beat.
-					Dim newCard As Cards.Deck.Card = New Cards.Deck.Card(jokerSuit, DirectCast([Enum].ToObject(GetType(FaceValue), valuesOrder(0)), FaceValue))
-					totals_1(newCard.FaceValue).Enqueue(newCard)
-					Me.PlaceFlush(totals_1, handNo)
+					Dim newCard As Cards.Deck.Card = New Cards.Deck.Card(jokerSuit, DirectCast(valuesOrder(0), FaceValue))
+					totalsCopy(newCard.FaceValue).Enqueue(newCard)
+					Me.PlaceFlush(totalsCopy, handNo)
 					Dim bestJoker As Cards.Deck.Card = newCard
 
 					' Best hands so far.
@@ -1521,9 +1514,8 @@ PutJokerBack:
 
 					Dim valueNo As Integer = 1
 					Do
-						totals_1 = Nothing
-						totals_1 = Me.CopyTotalFaceValues(totals)
-						totals_1(14).Dequeue()
+						totalsCopy = Me.CopyTotalFaceValues(totals)
+						totalsCopy(14).Dequeue()
 						If DirectCast(valuesOrder(valueNo), Integer) = 0 Then
 							' With only four suited cards, the joker has to stay in the flush, so
 							' the ace option is not tried.
@@ -1535,13 +1527,13 @@ PutJokerBack:
 								End If
 							Next
 							newCard = New Cards.Deck.Card(jokerSuit, FaceValue.Ace)
-							totals_1(1).Enqueue(newCard)
+							totalsCopy(1).Enqueue(newCard)
 						Else
-							newCard = New Cards.Deck.Card(jokerSuit, DirectCast([Enum].ToObject(GetType(FaceValue), DirectCast(valuesOrder(valueNo), Integer)), FaceValue))
-							totals_1(DirectCast(valuesOrder(valueNo), FaceValue)).Enqueue(newCard)
+							newCard = New Cards.Deck.Card(jokerSuit, DirectCast(valuesOrder(valueNo), FaceValue))
+							totalsCopy(DirectCast(valuesOrder(valueNo), FaceValue)).Enqueue(newCard)
 						End If
 
-						Me.PlaceFlush(totals_1, handNo)
+						Me.PlaceFlush(totalsCopy, handNo)
 
 						' Compare with the best hands so far.
 						Dim compared(1) As Integer
@@ -1611,9 +1603,8 @@ PutJokerBack:
 					Me.CardHand(handNo).JokerCardFace = bestJoker
 				Else
 					' No joker, the suit is already full.
-					totals_1 = Nothing
-					totals_1 = Me.CopyTotalFaceValues(totals)
-					Me.PlaceFlush(totals_1, handNo)
+					totalsCopy = Me.CopyTotalFaceValues(totals)
+					Me.PlaceFlush(totalsCopy, handNo)
 				End If
 				Return True
 			End If
@@ -1629,7 +1620,7 @@ PutJokerBack:
 			Dim suitFound As Boolean
 			Dim bestSuit As Suit
 			Dim rest() As Cards.Deck.Card
-			Dim totals_1() As Queue = Me.CopyTotalFaceValues(totals)
+			Dim totalsCopy() As Queue = Me.CopyTotalFaceValues(totals)
 			Dim pairCards() As Cards.Deck.Card = New Cards.Deck.Card(1) {}
 			Dim suitRef() As ArrayList = New ArrayList(3) {}
 			For I As Integer = 0 To 3
@@ -1637,11 +1628,11 @@ PutJokerBack:
 			Next
 			suitFound = False
 
-			If Me.CardQueuePoker(totals_1, 2, pairCards) Then
+			If Me.CardQueuePoker(totalsCopy, 2, pairCards) Then
 				' With a pair in front, look for a five card flush in the rest.
 				For Each value As Integer In Me.FaceValueOrder
-					While totals_1(value).Count > 0
-						hd = CType(totals_1(value).Dequeue, Cards.Deck.Card)
+					While totalsCopy(value).Count > 0
+						hd = CType(totalsCopy(value).Dequeue, Cards.Deck.Card)
 						suitRef(hd.Suit).Add(hd)
 					End While
 				Next
@@ -1664,16 +1655,15 @@ PutJokerBack:
 				End If
 
 				' Reset the suits.
-				totals_1 = Nothing
-				totals_1 = Me.CopyTotalFaceValues(totals)
+				totalsCopy = Me.CopyTotalFaceValues(totals)
 				For LoopCount As Integer = 0 To 3
 					suitRef(LoopCount).Clear()
 				Next
 			End If
 
 			For Each value As Integer In Me.FaceValueOrder
-				While totals_1(value).Count > 0
-					hd = CType(totals_1(value).Dequeue, Cards.Deck.Card)
+				While totalsCopy(value).Count > 0
+					hd = CType(totalsCopy(value).Dequeue, Cards.Deck.Card)
 					suitRef(hd.Suit).Add(hd)
 				End While
 			Next
@@ -1687,7 +1677,7 @@ PutJokerBack:
 			For otherSuit As Suit = Suit.Spades To Suit.Clubs
 				If otherSuit <> bestSuit Then
 					For Each card As Cards.Deck.Card In suitRef(otherSuit)
-						totals_1(card.FaceValue).Enqueue(card)
+						totalsCopy(card.FaceValue).Enqueue(card)
 					Next
 				End If
 			Next
@@ -1695,7 +1685,7 @@ PutJokerBack:
 			Select Case suitRef(bestSuit).Count
 				Case 5
 					' Flush in the back, the other two cards in front.
-					rest = IncrementQueueAllCards(totals_1)
+					rest = IncrementQueueAllCards(totalsCopy)
 					Me.CardHand(handNo).FrontCards = rest
 					suitRef(bestSuit).CopyTo(Me.CardHand(handNo).BackCards)
 					With Me.CardHand(handNo)
@@ -1708,7 +1698,7 @@ PutJokerBack:
 				' highest go in front.
 				Case 6, 7
 					If suitRef(bestSuit).Count = 6 Then
-						rest = IncrementQueueAllCards(totals_1)
+						rest = IncrementQueueAllCards(totalsCopy)
 						If Cards.Poker.CompareCard(CType(suitRef(bestSuit)(0), Cards.Deck.Card), rest(0)) = 1 Then
 							Me.CardHand(handNo).FrontCards(0) = CType(suitRef(bestSuit)(0), Cards.Deck.Card)
 							Me.CardHand(handNo).FrontCards(1) = rest(0)
@@ -1798,13 +1788,7 @@ PutJokerBack:
 
 			Public Function IsAtFront(ByVal cardNo As Integer) As Boolean
 				' Returns true if the card no is at front.
-				Dim atFront As Integer
-				If cardNo = Me.FrontSlots(0) OrElse cardNo = Me.FrontSlots(1) Then
-					atFront = 1
-				Else
-					atFront = 0
-				End If
-				Return CBool(atFront)
+				Return cardNo = Me.FrontSlots(0) OrElse cardNo = Me.FrontSlots(1)
 			End Function
 
 			''' <summary>
@@ -1814,23 +1798,23 @@ PutJokerBack:
 			''' </summary>
 			Public Overloads Function CardMove(ByVal cardNo As Integer) As Boolean
 				' Moves a card between the back hand and the two front hand slots.
-				Dim I1 As Integer, pnt2 As Point
+				Dim slot As Integer, frontPoint As Point
 				If (cardNo = Me.FrontSlots(0)) OrElse (cardNo = Me.FrontSlots(1)) Then
 					' The card goes back to its own place.
 					If cardNo = Me.FrontSlots(0) Then
-						I1 = 0
+						slot = 0
 					Else
-						I1 = 1
+						slot = 1
 					End If
-					Me.CardMove(cardNo, New Point((Me.Location.X + Me.CardLocationsBig(Me.FrontSlots(I1)).X), (Me.Location.Y + Me.CardLocationsBig(Me.FrontSlots(I1)).Y)))
-					Me.FrontSlots(I1) = -1
+					Me.CardMove(cardNo, New Point((Me.Location.X + Me.CardLocationsBig(Me.FrontSlots(slot)).X), (Me.Location.Y + Me.CardLocationsBig(Me.FrontSlots(slot)).Y)))
+					Me.FrontSlots(slot) = -1
 				Else
 					' The front hand only has space for two cards.
 					For I As Integer = 0 To 1
 						If (Me.FrontSlots(I) = -1) Then
 							Me.FrontSlots(I) = cardNo
-							pnt2 = New Point((Me.Location.X + Me.CardLocationsBig((7 + I)).X), (Me.Location.Y + Me.CardLocationsBig((7 + I)).Y))
-							Me.CardMove(cardNo, pnt2)
+							frontPoint = New Point((Me.Location.X + Me.CardLocationsBig((7 + I)).X), (Me.Location.Y + Me.CardLocationsBig((7 + I)).Y))
+							Me.CardMove(cardNo, frontPoint)
 							Return True
 						End If
 					Next

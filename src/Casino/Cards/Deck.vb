@@ -72,15 +72,15 @@ Namespace Casino.Cards
                 RND = New Random(1)
             End If
             ' The queue was cleared above, so dealt and undealt cards all return.
-            Dim max As Integer
+            Dim pick As Integer
             ' Picks come from a copy so cardList keeps every card, and each pick is removed so no
             ' card is queued twice. An empty deck throws here, since the loop body runs once
             ' before the test.
             Dim cardsInDeck As ArrayList = CType(cardList.Clone, ArrayList)
             Do
-                max = RND.Next(0, cardsInDeck.Count)
-                cardQueue.Enqueue(cardsInDeck.Item(max))
-                cardsInDeck.RemoveAt(max)
+                pick = RND.Next(0, cardsInDeck.Count)
+                cardQueue.Enqueue(cardsInDeck.Item(pick))
+                cardsInDeck.RemoveAt(pick)
             Loop Until cardsInDeck.Count = 0
         End Sub
 
@@ -89,17 +89,15 @@ Namespace Casino.Cards
         ''' JokerCard value of this call.
         ''' </summary>
         Public Sub AddJokers(ByVal total As Integer)
-            Dim loop_Renamed As Integer
-            For loop_Renamed = 0 To total - 1
+            Dim i As Integer
+            For i = 0 To total - 1
                 cardList.Add(JokerCard)
-            Next loop_Renamed
+            Next i
         End Sub
 
         Public Function Deal() As Card
-            Dim dealtCard As Deck.Card
             ' Throws InvalidOperationException once no cards remain.
-            dealtCard = CType(cardQueue.Dequeue, Card)
-            Return dealtCard
+            Return CType(cardQueue.Dequeue, Card)
         End Function
 
         Public Function RemainingCardsArray() As Card()

@@ -52,7 +52,6 @@ Namespace Casino.Cards
             g.DrawImage(tempImage, 0, 0)
             g.Dispose()
             tempImage.Dispose()
-            tempImage = Nothing
 
             ' The big sheet is a 4 by 14 grid; integer division drops spare pixels, so a 910 by
             ' 400 sheet gives 65 by 100 cells.

@@ -429,22 +429,22 @@ Namespace Casino.Cards
 
         ''' <summary>Returns -1 if array1 &lt; array2 or 1 if array1 &gt; array2.</summary>
         Private Function CompareArraysContainingAce(ByVal Array1() As Deck.Card, ByVal Array2() As Deck.Card) As Integer
-            Dim Card1(1) As Boolean
+            Dim aceLast(1) As Boolean
 
             ' An ace in the last position marks a 5-4-3-2-A straight. Two such hands draw. On its
             ' own, it loses only to an ace-high straight and beats any other.
-            Card1(0) = (Array1(Array1.Length - 1).FaceValue = FaceValue.Ace)
-            Card1(1) = (Array2(Array2.Length - 1).FaceValue = FaceValue.Ace)
+            aceLast(0) = (Array1(Array1.Length - 1).FaceValue = FaceValue.Ace)
+            aceLast(1) = (Array2(Array2.Length - 1).FaceValue = FaceValue.Ace)
 
-            If Card1(0) AndAlso Card1(1) Then
+            If aceLast(0) AndAlso aceLast(1) Then
                 Return 0
-            ElseIf Card1(0) Then
+            ElseIf aceLast(0) Then
                 If Array2(0).FaceValue = FaceValue.Ace Then
                     Return -1
                 Else
                     Return 1
                 End If
-            ElseIf Card1(1) Then
+            ElseIf aceLast(1) Then
                 If Array1(0).FaceValue = FaceValue.Ace Then
                     Return 1
                 Else

@@ -61,8 +61,8 @@ Namespace Casino.CardGame
                 cardLocations(ii) = New Point(13 * ii, ii * 2)
             Next
 
-            'Initialize player hand
-            Hands(0) = New WarHand(Me, New Point(&H54, 8), New Point(0, 0))
+            'Initialize dealer hand
+            Hands(0) = New WarHand(Me, New Point(84, 8), New Point(0, 0))
             Hands(0).Layers(1, 1, 1)
             ' The dealer gets its own copy of the offsets. Spots 1 to 3 share one array instance,
             ' so changing it for one spot changes all three.
@@ -71,7 +71,7 @@ Namespace Casino.CardGame
             'Initialize main hands
             For ii = 1 To 3
                 ' Spot 1 is rightmost (x 178) and spot 3 leftmost (x 18), 80 px apart.
-                Hands(ii) = New WarHand(Me, New Point(&HB2 - (ii - 1) * 80, &H8E), New Point(&HC1 - (ii - 1) * 80, &HBE))
+                Hands(ii) = New WarHand(Me, New Point(178 - (ii - 1) * 80, 142), New Point(193 - (ii - 1) * 80, 190))
                 Hands(ii).Layers(1, 1, 1)
                 Hands(ii).CardLocationsBig = cardLocations
                 ' Bet regions follow the same right-to-left order: spot 1 at x 180, spot 3 at x
@@ -82,7 +82,7 @@ Namespace Casino.CardGame
 
             'initialize tie hands
             For ii = 4 To 6
-                Hands(ii) = New WarHand(Me, New Point, New Point(&HC1 - (ii - 4) * 80, &H68))
+                Hands(ii) = New WarHand(Me, New Point, New Point(193 - (ii - 4) * 80, 104))
                 Hands(ii).Layers(1, 1, 1)
                 ' Tie regions sit above the main regions and are wider, e.g. spot 4 spans x 170 to
                 ' 230.
@@ -380,7 +380,7 @@ Namespace Casino.CardGame
             'Save current bets
             Me.Rebet.Clear()
             For ii As Integer = 1 To 6
-                If Hands(ii).Bet > 0 AndAlso Hands(ii).Bet > 0 Then Me.Rebet.Add(ii, Hands(ii).Bet)
+                If Hands(ii).Bet > 0 Then Me.Rebet.Add(ii, Hands(ii).Bet)
             Next
 
             Me.Info("Dealing…")
@@ -411,7 +411,7 @@ Namespace Casino.CardGame
                 End If
             Next
 
-            'Deal player hand
+            'Deal dealer hand
             Hands(0).CardsToBig()
             Hands(0).AddCard(False) = Me.Deck.Deal()
             System.Threading.Thread.Sleep(250)
@@ -468,7 +468,7 @@ Namespace Casino.CardGame
 
         Private Sub Threaded_ShowOutcome(ByVal args() As Object)
 
-            Dim winnings, originalTotalBet As Single
+            Dim winnings, lostTotal As Single
 
             Me.Info(String.Empty)
 
@@ -479,7 +479,7 @@ Namespace Casino.CardGame
                 If Hands(ii).Bet > 0 Then
                     Select Case Hands(ii).State
                         Case GameState.Lose
-                            originalTotalBet += Hands(ii).Bet
+                            lostTotal += Hands(ii).Bet
                             Hands(ii).Result = New String() {"Bet lose: $" & Hands(ii).Bet.ToString("N2")}
                             Hands(ii).Bet = 0
                         Case GameState.Surrender
@@ -487,7 +487,7 @@ Namespace Casino.CardGame
                             ' surrendered. Only the forfeited half is reported as lost, and the
                             ' bet is not zeroed here.
                             winnings = CSng(Hands(ii).Bet * 0.5)
-                            originalTotalBet += winnings
+                            lostTotal += winnings
                             Hands(ii).Result = New String() {"Surrender, lose: $" & winnings.ToString("N2")}
                         Case GameState.Win
                             Me.mWinTotal += Hands(ii).Bet
@@ -521,7 +521,7 @@ Namespace Casino.CardGame
 
                                 'Bet loses
                             ElseIf playerScore < dealerScore Then
-                                originalTotalBet += Hands(ii).Bet
+                                lostTotal += Hands(ii).Bet
                                 Hands(ii).Result = New String() {"Bet lose: $" & Hands(ii).Bet.ToString("N2")}
                                 Hands(ii).Bet = 0
 
@@ -542,13 +542,13 @@ Namespace Casino.CardGame
                             Hands(ii).Result = New String() {"Bet win: $" & winnings.ToString("N2")}
                             Hands(ii).Chips(0).Index = 2 'Update chip
                         Case GameState.Lose
-                            originalTotalBet += Hands(ii).Bet
+                            lostTotal += Hands(ii).Bet
                             Hands(ii).Bet = 0
                     End Select
                 End If
             Next
 
-            Me.Result = New String() {"Win: $" & Me.mWinTotal.ToString("N2"), "Lose: $" & originalTotalBet.ToString("N2")}
+            Me.Result = New String() {"Win: $" & Me.mWinTotal.ToString("N2"), "Lose: $" & lostTotal.ToString("N2")}
             Me.Info(Me.Result)
 
             Me.BtnNewGame.Visible = True
@@ -577,12 +577,12 @@ Namespace Casino.CardGame
         Private Sub ButtonRebet() Handles Me.ButtonRebet_Clicked
 
             Dim amount, handIndex As Integer
-            Dim iDspEnum As IDictionaryEnumerator = Me.Rebet.GetEnumerator()
+            Dim entry As IDictionaryEnumerator = Me.Rebet.GetEnumerator()
             Dim totalUsed As Integer
 
-            While (iDspEnum.MoveNext())
-                handIndex = CType(iDspEnum.Key, Integer)
-                amount = CType(iDspEnum.Value, Integer)
+            While (entry.MoveNext())
+                handIndex = CType(entry.Key, Integer)
+                amount = CType(entry.Value, Integer)
                 ' Each saved spot is restored only if the remaining bank covers it. A spot that
                 ' doesn't fit is skipped while later ones may still be placed. A tie bet restored
                 ' without its main spot is then rejected by ButtonDeal.
@@ -613,7 +613,7 @@ Namespace Casino.CardGame
 
 #Region " Async "
 
-        Private Sub Threaded_Win()
+        Private Sub Threaded_War()
             Me.ThreadRunning = True
 
             ' Three cards go to the dealer hand before any war card. GetScore reads only the last
@@ -642,7 +642,7 @@ Namespace Casino.CardGame
                 End If
             Next
 
-            'Deal player hand
+            'Deal dealer hand
             Hands(0).AddCard(False) = Me.Deck.Deal()
             System.Threading.Thread.Sleep(250)
             If Me.ThreadCloseRequested Then
@@ -706,8 +706,7 @@ Namespace Casino.CardGame
                     ' mHand is reset before the war deal. Threaded_Deal sets it again to the first
                     ' bet spot in the next round.
                     mHand = 0
-                    Me.Thread = Nothing
-                    Me.Thread = New System.Threading.Thread(AddressOf Me.Threaded_Win)
+                    Me.Thread = New System.Threading.Thread(AddressOf Me.Threaded_War)
                     Me.Thread.Start()
                 Else
                     Threaded_ShowOutcome(Nothing)
@@ -716,7 +715,7 @@ Namespace Casino.CardGame
 
         End Sub
 
-        Private Sub Threaded_Play_EventHandler(ByVal sender As Object, ByVal e As EventArgs) Handles btnSurrender.Click
+        Private Sub Threaded_Surrender_EventHandler(ByVal sender As Object, ByVal e As EventArgs) Handles btnSurrender.Click
 
             Me.btnSurrender.Visible = False
             Me.btnWar.Visible = False
@@ -803,7 +802,7 @@ Namespace Casino.CardGame
                     If Me.BtnRebet.Visible = True Then Me.BtnRebet_Click(Nothing, Nothing)
                     'Surrender
                 Case Keys.S
-                    If Me.btnSurrender.Visible = True Then Me.Threaded_Play_EventHandler(Nothing, Nothing)
+                    If Me.btnSurrender.Visible = True Then Me.Threaded_Surrender_EventHandler(Nothing, Nothing)
                     'War
                 Case Keys.W
                     If Me.btnWar.Visible = True Then Me.Threaded_War_EventHandler(Nothing, Nothing)

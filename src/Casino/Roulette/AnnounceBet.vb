@@ -97,7 +97,7 @@ Friend NotInheritable Class AnnounceBet
         With Me.m_lbxBets
             .Bounds = New Rectangle(4, 24, 126, 72)
             .Parent = Me
-            .Font = New Drawing.Font("Tahamo", 8, Drawing.FontStyle.Regular)
+            .Font = New Drawing.Font("Tahoma", 8, Drawing.FontStyle.Regular)
             .BringToFront()
         End With
 
@@ -227,11 +227,11 @@ Friend NotInheritable Class AnnounceBet
         Dim data As String = CType(RM.GetObject("RouletteAnnounceBet.dat"), String)
         ' Each line must read "title#numbers"; a line without '#', such as an empty trailing line,
         ' leaves combination(1) out of range.
-        Dim lines() As String = data.Split(ChrW(&HA))
+        Dim lines() As String = data.Split(ControlChars.Lf)
         Dim combination As String() = New String(1) {}
 
         For i As Integer = 0 To lines.Length - 1
-            combination = lines(i).Split(ChrW(&H23))
+            combination = lines(i).Split("#"c)
             Me.m_lbxBets.Items.Add(New BetCombinations(combination(0), combination(1)))
         Next i
 
@@ -250,7 +250,7 @@ Friend NotInheritable Class AnnounceBet
         End If
 
         For i As Integer = 0 To data.Length - 1
-            If data(i) = ChrW(&H7C) Then
+            If data(i) = "|"c Then
                 numbers.Append(vbCrLf)
                 chips += 1
             Else
@@ -323,11 +323,11 @@ Friend NotInheritable Class AnnounceBet
             bets.Bet = CInt(Me.nudBet.Value)
             ' The numbers text uses CRLF between groups, so splitting on LF and trimming CR gives
             ' one entry per group; "1" CRLF "2" becomes {"1", "2"}.
-            Dim numbers As String() = Me.m_tbxNumbers.Text.Split(ChrW(&HA))
+            Dim numbers As String() = Me.m_tbxNumbers.Text.Split(ControlChars.Lf)
 
             '- Remove newline(s)
             For i As Integer = 0 To numbers.Length - 1
-                numbers(i) = numbers(i).TrimEnd(ChrW(&HD))
+                numbers(i) = numbers(i).TrimEnd(ControlChars.Cr)
             Next
 
             '- Return data

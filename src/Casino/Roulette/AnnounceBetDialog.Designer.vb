@@ -16,8 +16,8 @@ Namespace Casino.Roulette
         Private WithEvents m_btnCancel As CGButton
         Private WithEvents m_lbxBets As New System.Windows.Forms.ListBox
         Private txtDescription As New System.Windows.Forms.TextBox
-        Private mult_textBox As New System.Windows.Forms.TextBox
-        Private total_textBox As New System.Windows.Forms.TextBox
+        Private txtMult As New System.Windows.Forms.TextBox
+        Private txtTotal As New System.Windows.Forms.TextBox
 
     End Class
 End Namespace

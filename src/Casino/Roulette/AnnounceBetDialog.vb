@@ -108,7 +108,7 @@ Namespace Casino.Roulette
                     .Bounds = New System.Drawing.Rectangle(4, 24, 126, 72)
 
                     .Parent = Me
-                    .Font = New Font("Tahamo", 8, FontStyle.Regular)
+                    .Font = New Font("Tahoma", 8, FontStyle.Regular)
                     .BringToFront()
                 End With
                 '
@@ -201,7 +201,7 @@ Namespace Casino.Roulette
                 ' txtMult
                 '
 
-                With Me.mult_textBox
+                With Me.txtMult
                     .Bounds = New System.Drawing.Rectangle(132, 112, 24, 20)
 
                     .ReadOnly = True
@@ -233,7 +233,7 @@ Namespace Casino.Roulette
                 ' txtTotal
                 '
 
-                With Me.total_textBox
+                With Me.txtTotal
                     .Parent = Me
 
                     .Bounds = New System.Drawing.Rectangle(172, 112, 60, 20)
@@ -260,7 +260,7 @@ Namespace Casino.Roulette
 
 
 #Region " Private "
-        Private Sub btn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnOK.Click
+        Private Sub m_btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnOK.Click
             ' Disabled before the result is set so no further clicks or input reach the dialog
             ' while it closes.
             Me.Enabled = False
@@ -277,8 +277,8 @@ Namespace Casino.Roulette
         Private Sub FillBets()
             ' Each resource line has the form "title#numbers". A line without "#" has no parts(1)
             ' and throws, including an empty trailing line.
-            Dim laySplit As String = CType(RM.GetObject("RouletteAnnounceBet.dat"), String)
-            Dim s() As String = laySplit.Split(New Char() {ControlChars.Lf})
+            Dim data As String = CType(RM.GetObject("RouletteAnnounceBet.dat"), String)
+            Dim s() As String = data.Split(New Char() {ControlChars.Lf})
             Dim parts(1) As String
             Dim i As Integer
             For i = 0 To s.Length - 1
@@ -307,7 +307,7 @@ Namespace Casino.Roulette
                 End If
             Next
             Me.txtDescription.Text = sb.ToString
-            Me.mult_textBox.Text = mult.ToString()
+            Me.txtMult.Text = mult.ToString()
             ' Caps the per-chip value so that chips times value stays within the table maximum.
             ' Integer division rounds down: a maximum of 1000 with 3 chips gives 333, a total of
             ' 999. If mult exceeds the table maximum, the cap becomes 0.
@@ -327,9 +327,9 @@ Namespace Casino.Roulette
         End Sub
 
         Private Sub nudBet_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BetInput.ValueChanged
-            ' Expects mult_textBox to already hold an integer, which is written only on list
+            ' Expects txtMult to already hold an integer, which is written only on list
             ' selection. A value change before any selection would fail to parse.
-            Me.total_textBox.Text = (Me.BetInput.Value * Integer.Parse(Me.mult_textBox.Text)).ToString()
+            Me.txtTotal.Text = (Me.BetInput.Value * Integer.Parse(Me.txtMult.Text)).ToString()
         End Sub
 #End Region
 

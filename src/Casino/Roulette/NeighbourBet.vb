@@ -75,7 +75,7 @@ Namespace Casino.Roulette
                 With lblNeighbours
                     .Bounds = New Rectangle(76, 64, 152, 16)
                     .Parent = Me
-                    .Font = New Font("Tahamo", 8.0!, FontStyle.Bold)
+                    .Font = New Font("Tahoma", 8.0!, FontStyle.Bold)
                 End With
 
                 'Bet: label
@@ -250,34 +250,28 @@ Namespace Casino.Roulette
 
         'Track bar value changed
         Private Sub m_tbrNumber_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_tbrNumber.ValueChanged
-            Dim gBoundLines As Graphics = Graphics.FromImage(BackBitmap)
-
             'Display the numbers at each of the individual points
             Me.m_resultBox.DisplayNumber(CInt(m_tbrNumber.Value - 1))
 
             'Find neighbours of m_tbrNumber.Value.
             Me.FindNeighbours()
-
-            gBoundLines.Dispose()
         End Sub
 
         'Find the neighbours of m_tbrNumber.Value
         Private Sub FindNeighbours()
-            Dim i, j, tmp, result As Integer
+            Dim i, j, tmp As Integer
 
             ' Cleared first because the text is built by appending, so each call rebuilds it. It
             ' stays empty when no wheel slot matches the selected number.
             lblNeighbours.Text = ""
 
-            result = 0
-
-            For i = result To Wheel.Numbers(TableGame.Roulette.Type.European).Length - 1
+            For i = 0 To Wheel.Numbers(TableGame.Roulette.Type.European).Length - 1
 
                 'Find the number being selected against.
                 If Wheel.Numbers(TableGame.Roulette.Type.European)(i) = (Me.m_tbrNumber.Value - 1) Then
                     ' Walks from n wheel slots before the match to n slots after it, so the label
                     ' lists 2n+1 numbers in wheel order with the selected number in the middle.
-                    For j = CInt(-1 * CInt(Me.m_nudNeighbours.Value)) To CInt(Me.m_nudNeighbours.Value)
+                    For j = -CInt(Me.m_nudNeighbours.Value) To CInt(Me.m_nudNeighbours.Value)
                         'Find the neighbour being selected
                         tmp = i + j
 
@@ -330,7 +324,7 @@ Namespace Casino.Roulette
         Private Sub nudControl_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles m_nudNeighbours.LostFocus, nudBet.LostFocus
             'Disable the background behind the MasterWindow.
             If Me.Parent.InputPanel.Enabled = True Then
-                ' Undoes nudControl_GotFocus, so m_pnlBackground stays enabled only while one of
+                ' Undoes nudControl_GotFocus, so the input panel stays enabled only while one of
                 ' the two up-down controls has focus.
                 Me.Parent.InputPanel.Enabled = False
             End If

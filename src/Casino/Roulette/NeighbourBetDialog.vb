@@ -56,7 +56,7 @@ Namespace Casino.Roulette
                 With Me.m_lblNumbers
                     .Bounds = New Rectangle(76, 64, 152, 16)
                     .Parent = Me
-                    .Font = New Font("Tahamo", 8, FontStyle.Bold)
+                    .Font = New Font("Tahoma", 8, FontStyle.Bold)
                 End With
 
                 Dim label As Label
@@ -90,8 +90,8 @@ Namespace Casino.Roulette
                 End With
 
                 ' Label: x 
-                Dim label2 As New Label
-                With label2
+                Dim lblTimes As New Label
+                With lblTimes
                     .Bounds = New Rectangle(120, 98, 16, 16)
                     .Parent = Me
                     .Text = "x"
@@ -113,8 +113,8 @@ Namespace Casino.Roulette
                 End With
 
                 ' Label: =
-                Dim label3 As New Label
-                With label3
+                Dim lblEqual As New Label
+                With lblEqual
                     .Bounds = New Rectangle(158, 98, 16, 16)
                     .Parent = Me
                     .Text = "="
@@ -162,27 +162,23 @@ Namespace Casino.Roulette
 
 #Region " Methods "
 
-        Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnOK.Click
+        Private Sub m_btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnOK.Click
             ' Disables the panel once a result is chosen, so no further input changes the returned
             ' data.
             Me.Enabled = False
             Me.CurrentOutcome = Windows.Forms.DialogResult.OK
         End Sub
-        Private Sub btnCANCEL_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnCancel.Click
+        Private Sub m_btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnCancel.Click
             Me.Enabled = False
             Me.CurrentOutcome = Windows.Forms.DialogResult.Cancel
         End Sub
 
         Private Sub UpdateResult(ByVal sender As Object, ByVal e As EventArgs) Handles m_tbrNumber.ValueChanged
-            Dim g As Graphics = Graphics.FromImage(Me.BackBitmap)
-
             Dim num As Int32 = Me.m_tbrNumber.Value - 1
 
 
             Me.m_rsbResult.DisplayNumber(num)
             Me.UpdateNumbers()
-
-            g.Dispose()
 
         End Sub
 
@@ -197,21 +193,21 @@ Namespace Casino.Roulette
                 ' subtracted before searching the wheel order for the chosen number.
                 If Roulette.Numbers(TableGame.Roulette.Type.European)(i) = Me.m_tbrNumber.Value - 1 Then
 
-                    Dim num2 As Int32
-                    Dim curentPosition As Integer = i
+                    Dim pocket As Int32
+                    Dim currentPosition As Integer = i
 
                     ' Walks from n positions before the found wheel position to n after it, giving
                     ' 2n+1 numbers in wheel order. For example, with n = 2 at position 1, it takes
                     ' positions 36, 0, 1, 2 and 3.
-                    For index As Int32 = CInt(-1 * Convert.ToInt32(Me.m_nudNeighbours.Value)) To Convert.ToInt32(Me.m_nudNeighbours.Value)
-                        num2 = curentPosition + index
+                    For index As Int32 = -Convert.ToInt32(Me.m_nudNeighbours.Value) To Convert.ToInt32(Me.m_nudNeighbours.Value)
+                        pocket = currentPosition + index
                         ' A negative position wraps by adding 37, and a position past the end
                         ' wraps with Mod 37. Both assume a 37-pocket European wheel.
-                        If num2 < 0 Then
-                            num2 += 37
-                            Me.m_lblNumbers.Text &= Roulette.Numbers(TableGame.Roulette.Type.European)(num2) & " "
+                        If pocket < 0 Then
+                            pocket += 37
+                            Me.m_lblNumbers.Text &= Roulette.Numbers(TableGame.Roulette.Type.European)(pocket) & " "
                         Else
-                            Me.m_lblNumbers.Text &= Roulette.Numbers(TableGame.Roulette.Type.European)(num2 Mod 37) & " "
+                            Me.m_lblNumbers.Text &= Roulette.Numbers(TableGame.Roulette.Type.European)(pocket Mod 37) & " "
                         End If
                     Next
 
@@ -248,12 +244,12 @@ Namespace Casino.Roulette
             Me.m_tbxTotal.Text = "$" & CInt(Me.BetAmount.Value * Int32.Parse(Me.m_tbxNumberOfBets.Text))
         End Sub
 
-        Private Sub GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles BetAmount.GotFocus, m_nudNeighbours.GotFocus
+        Private Sub NumericBox_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles BetAmount.GotFocus, m_nudNeighbours.GotFocus
             ' Shows the input panel only while a numeric box has focus.
             Me.Parent.InputPanel.Enabled = True
         End Sub
 
-        Private Sub LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles BetAmount.LostFocus, m_nudNeighbours.LostFocus
+        Private Sub NumericBox_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles BetAmount.LostFocus, m_nudNeighbours.LostFocus
             If Me.Parent.InputPanel.Enabled Then Me.Parent.InputPanel.Enabled = False
         End Sub
 
@@ -276,9 +272,9 @@ Namespace Casino.Roulette
 
         Public Overrides Property Data() As Object
             Get
-                Dim bd As New BetData
+                Dim result As New BetData
                 ' The stake returned is per chip. The total is not stored.
-                bd.Bet = Convert.ToInt32(BetAmount.Value)
+                result.Bet = Convert.ToInt32(BetAmount.Value)
 
                 Dim numbersText As String = m_lblNumbers.Text
                 Dim nums() As Int32
@@ -288,8 +284,8 @@ Namespace Casino.Roulette
                 For i As Int32 = 0 To a.Length - 1
                     nums(i) = Int32.Parse(a(i))
                 Next
-                bd.Numbers = nums
-                Return bd
+                result.Numbers = nums
+                Return result
             End Get
             Set(ByVal value As Object)
 

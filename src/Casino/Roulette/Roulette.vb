@@ -42,8 +42,8 @@ Namespace Casino.Roulette
         Private m_oGame As Game
         Private m_pntCenter As Point
         Private m_imgDefault As Bitmap
-        Private m_whlStopped As Sprite
-        Private m_whlControl As Sprite
+        Private m_ball As Sprite
+        Private m_wheel As Sprite
         Private m_blnSpinning As Boolean
         Private m_iDegree As Integer
 
@@ -59,10 +59,10 @@ Namespace Casino.Roulette
 
         Private m_sndBallRolling As SoundEffect
 
-        Private m_fBallStoppedAt As Integer
+        Private m_iBallStopDegree As Integer
         Private m_iInitialRunTicks As Integer
         Private m_iBallTicks As Integer
-        Private m_iBallSpeed As Integer
+        Private m_iBallDistance As Integer
 #End Region
 
 #Region " Constructor "
@@ -83,8 +83,8 @@ Namespace Casino.Roulette
             End Select
 
             ' The wheel turns under the ball on its own layer; Location places both.
-            Me.m_whlControl = New Sprite(CType(RM.GetObject("RouletteWheel.png"), Bitmap), 12, 1, oGame)
-            Me.m_whlStopped = New Sprite(CType(RM.GetObject("RouletteBall.png"), Bitmap), 1, 2, oGame)
+            Me.m_wheel = New Sprite(CType(RM.GetObject("RouletteWheel.png"), Bitmap), 12, 1, oGame)
+            Me.m_ball = New Sprite(CType(RM.GetObject("RouletteBall.png"), Bitmap), 1, 2, oGame)
             Me.m_sndBallRolling = New SoundEffect("RouletteBall.wav")
 
             Me.m_tmrWheel = New Timer()
@@ -99,7 +99,7 @@ Namespace Casino.Roulette
 #Region " Events "
         Private Sub m_tmrWheel_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_tmrWheel.Tick
             ' Twelve wheel frames, each turning the wheel 30 degrees, as PositionBall assumes.
-            m_whlControl.Index = (m_whlControl.Index + 1) Mod 12
+            m_wheel.Index = (m_wheel.Index + 1) Mod 12
 
             ' Once stopped, the ball is redrawn every frame so it rides with the wheel.
             If Not Me.m_blnSpinning Then
@@ -127,19 +127,19 @@ Namespace Casino.Roulette
         Public WriteOnly Property Location() As Point
             Set(ByVal Value As Point)
                 Me.m_pntCenter = Value
-                Me.m_whlControl.Location = Value
+                Me.m_wheel.Location = Value
                 ' Ball centre sits 66 right and 65 down from the wheel location.
-                Me.m_iX = Me.m_whlControl.Location.X - 3 + 69
-                Me.m_iY = Me.m_whlControl.Location.Y + 68 - 3
+                Me.m_iX = Me.m_wheel.Location.X - 3 + 69
+                Me.m_iY = Me.m_wheel.Location.Y + 68 - 3
             End Set
         End Property
 
         Public Property Wheel() As Sprite
             Get
-                Return Me.m_whlControl
+                Return Me.m_wheel
             End Get
             Set(ByVal Value As Sprite)
-                Me.m_whlControl = Value
+                Me.m_wheel = Value
             End Set
         End Property
 #End Region
@@ -171,12 +171,12 @@ Namespace Casino.Roulette
             Me.m_iNumber = RND.Next(0, Me.m_hshWheelNumbers.Count)
             Me.m_iDegree = Me.GetStopDegree(Me.m_iNumber)
             ' Kept aside because m_iDegree advances while the ball runs.
-            Me.m_fBallStoppedAt = m_iDegree
+            Me.m_iBallStopDegree = m_iDegree
             Me.m_iInitialRunTicks = 0
             Me.m_iBallTicks = 0
-            ' m_iBallSpeed is passed as the ball's distance from the centre, so lowering it
+            ' m_iBallDistance is passed as the ball's distance from the centre, so lowering it
             ' spirals the ball inward.
-            Me.m_iBallSpeed = 71  'Initial
+            Me.m_iBallDistance = 71  'Initial
 
             Me.m_blnSpinning = True
             Me.m_tmrBall.Enabled = True
@@ -202,16 +202,16 @@ Namespace Casino.Roulette
         Private Sub PositionBall(Optional ByVal iBallRadius As Integer = 52)
             ' Subtracting 30 per wheel frame keeps the ball on its pocket as the wheel turns, e.g.
             ' pocket 90 at frame 2 gives 390, the same point as 30.
-            Dim iPosition As Integer = Me.m_iDegree + (360 - Me.m_whlControl.Index * 30)
+            Dim iPosition As Integer = Me.m_iDegree + (360 - Me.m_wheel.Index * 30)
 
-            Me.m_whlStopped.Location = New Point((iBallRadius * Math.Cos(iPosition * MATH_PI_RADIANS)) + Me.m_iX, _
+            Me.m_ball.Location = New Point((iBallRadius * Math.Cos(iPosition * MATH_PI_RADIANS)) + Me.m_iX, _
                 (iBallRadius * Math.Sin(iPosition * MATH_PI_RADIANS)) + Me.m_iY)
         End Sub
 
         Public Shared Function IsBlack(ByVal tabletype As TableGame.Roulette.Type, ByVal number As Integer) As Boolean
             Dim black As String
 
-            If tabletype = tabletype.American Then
+            If tabletype = TableGame.Roulette.Type.American Then
                 black = "|2|4|6|8|10|11|13|15|17|20|22|24|26|28|29|31|33|35|"
 
             Else
@@ -229,7 +229,7 @@ Namespace Casino.Roulette
         End Function
 
         Public Shared Function Numbers(ByVal tabletype As TableGame.Roulette.Type) As Integer()
-            If tabletype = tabletype.American Then
+            If tabletype = TableGame.Roulette.Type.American Then
                 ' Pockets in wheel order starting from 0: 38 on the American wheel, 37 on the
                 ' European.
                 Return New Integer() {0, 28, 9, 26, 30, 11, 7, 20, 32, 17, 5, 22, 34, 15, 3, 24, 36, 13, 1, _
@@ -249,26 +249,26 @@ Namespace Casino.Roulette
             ' by 2 each (71 to 47), and tick 37 stops the ball.
             If Me.m_iBallTicks > (24 + Me.m_iInitialRunTicks) Then
                 If Me.m_iBallTicks > (36 + Me.m_iInitialRunTicks) Then
-                    Me.m_iBallSpeed = 51
+                    Me.m_iBallDistance = 51
                     Me.m_tmrBall.Enabled = False
                     Me.m_blnSpinning = False
 
                     ' Lands on the drawn pocket whatever angle the run reached.
-                    Me.m_iDegree = Me.m_fBallStoppedAt
+                    Me.m_iDegree = Me.m_iBallStopDegree
                     Me.PositionBall()
 
                     RaiseEvent BallStopped()
 
                 Else
                     'Start slowing the ball
-                    Me.m_iBallSpeed -= 2
+                    Me.m_iBallDistance -= 2
                     Me.m_iDegree = (m_iDegree + 30) Mod 360
-                    Me.PositionBall(Me.m_iBallSpeed)
+                    Me.PositionBall(Me.m_iBallDistance)
                 End If
 
             Else  'Ball running at constant high speed via runticks
                 Me.m_iDegree = (m_iDegree + 30) Mod 360
-                Me.PositionBall(Me.m_iBallSpeed)
+                Me.PositionBall(Me.m_iBallDistance)
 
             End If
         End Sub

@@ -58,7 +58,7 @@ Namespace Casino.Roulette
 
         Private m_wheelOffSet As Integer
 
-        Private m_radias As Integer
+        Private m_radius As Integer
 
         Public Event BallStopped()
 
@@ -140,7 +140,7 @@ Namespace Casino.Roulette
             m_rollOffset = 0
 
             m_ballRolls = 0
-            m_radias = 71
+            m_radius = 71
 
             m_ballRolling = True
 
@@ -190,7 +190,7 @@ Namespace Casino.Roulette
         ''' </summary>
         Public Shared Function Numbers(ByVal tabletype As TableGame.Roulette.Type) As Integer()
             If tabletype = TableGame.Roulette.Type.American Then
-                Return New Integer() {0, 28, 9, 26, 30, 11, 7, 20, 32, 17, 5, 22, 34, 15, 3, 24, 36, 13, 1, 37, 27, 10, 25, 29, 12, 8, 19, 31, 18, 6, 21, 33, 16, 4, 23, 35, 14, 2}
+                Return New Integer() {0, 28, 9, 26, 30, 11, 7, 20, 32, 17, 5, 22, 34, 15, 3, 24, 36, 13, 1, DOUBLE_ZERO, 27, 10, 25, 29, 12, 8, 19, 31, 18, 6, 21, 33, 16, 4, 23, 35, 14, 2}
             Else
                 Return New Integer() {0, 26, 3, 35, 12, 28, 7, 29, 18, 22, 9, 31, 14, 20, 1, 33, 16, 24, 5, 10, 23, 8, 30, 11, 36, 13, 27, 6, 34, 17, 25, 2, 21, 4, 19, 15, 32}
             End If
@@ -207,7 +207,7 @@ Namespace Casino.Roulette
             If m_ballRolls > (24 + m_rollOffset) Then
 
                 If m_ballRolls > (36 + m_rollOffset) Then
-                    m_radias = 51
+                    m_radius = 51
                     m_tmrBall.Enabled = False
                     m_ballRolling = False
                     m_ballAngle = m_ballTargetAngle
@@ -217,13 +217,13 @@ Namespace Casino.Roulette
                     ' call Roll again.
                     RaiseEvent BallStopped()
                 Else
-                    m_radias = m_radias - 2
+                    m_radius = m_radius - 2
                     m_ballAngle = (m_ballAngle + 30) Mod 360
-                    UpdateBallLocation(m_radias)
+                    UpdateBallLocation(m_radius)
                 End If
             Else
                 m_ballAngle = (m_ballAngle + 30) Mod 360
-                UpdateBallLocation(m_radias)
+                UpdateBallLocation(m_radius)
             End If
 
         End Sub

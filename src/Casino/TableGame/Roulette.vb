@@ -146,19 +146,19 @@ Namespace Casino.TableGame
         Private m_bmpIndex As Integer
         Private m_shiftIndex As Integer
         Private m_totalNumbers As Integer
-        Private m_shiftColumn As Integer
-        Private m_numberRows As Integer
-        Private m_outsideRows As Integer
-        Private m_outsideColumns As Integer
-        Private m_layerPuckEuro As Integer
-        Private m_layerPuck As Integer
-        Private m_table As ResultHistoryPanel
+        Private m_threeNumberTop As Integer
+        Private m_fourNumberTop As Integer
+        Private m_fiveNumberArea As Integer
+        Private m_sixLineTop As Integer
+        Private m_evenMoneyTop As Integer
+        Private m_outsideTop As Integer
+        Private m_history As ResultHistoryPanel
         Private m_resultBox As RouletteResultBox
         Private m_settings As Settings
 
         '內注輸入版面
         Private m_betInsidePanel As AnnounceBetDialog
-        Private m_betInsidePanel2 As NeighbourBetDialog
+        Private m_neighbourBetDialog As NeighbourBetDialog
         ''' <summary>
         ''' 中獎號碼籌碼
         ''' </summary>
@@ -178,9 +178,9 @@ Namespace Casino.TableGame
             MyBase.New(3)
             m_settings = settings
             ' Line height is (138 - 2) \ 12 = 11 pixels, so twelve results fit.
-            m_table = New ResultHistoryPanel(Me, New Rectangle(3, 36, 30, 138), 1)
-            m_table.TotalLines = 12
-            m_table.TextFont = New Font("Tahoma", 8, FontStyle.Regular)
+            m_history = New ResultHistoryPanel(Me, New Rectangle(3, 36, 30, 138), 1)
+            m_history.TotalLines = 12
+            m_history.TextFont = New Font("Tahoma", 8, FontStyle.Regular)
 
             TableChips = CType(Globals.RM.GetObject("ChipSmall.png"), Bitmap)
             TableChipGray = CType(Globals.RM.GetObject("ChipSmallGray.png"), Bitmap)
@@ -193,37 +193,37 @@ Namespace Casino.TableGame
             Me.BetTotalMax = m_settings.BetTotalMax
             Me.WinLimit = m_settings.WinLimit
 
-            ' m_layerPuck is the first dozen area. Columns follow at +3..+5. Low/high, even/odd
-            ' and red/black sit at +6..+11, shifted by m_shiftIndex. m_layerPuckEuro equals
-            ' m_layerPuck + m_shiftIndex + 6, which is the first of those six even-money areas:
+            ' m_outsideTop is the first dozen area. Columns follow at +3..+5. Low/high, even/odd
+            ' and red/black sit at +6..+11, shifted by m_shiftIndex. m_evenMoneyTop equals
+            ' m_outsideTop + m_shiftIndex + 6, which is the first of those six even-money areas:
             ' 150 + 0 + 6 = 156, and 145 + 6 + 6 = 157.
             Select Case m_settings.TableType
                 Case Type.American
                     Me.Text = "American Roulette"
-                    m_layerPuckEuro = 156
+                    m_evenMoneyTop = 156
                     LoadData(DirectCast(Globals.RM.GetObject("RouletteUSA.dat"), String))
                     Me.Background = CType(Globals.RM.GetObject("RouletteUSATable.png"), Bitmap)
                     m_shiftIndex = 0
                     m_totalNumbers = 38
-                    m_shiftColumn = 100
-                    m_numberRows = 116
-                    m_outsideRows = 138
-                    m_outsideColumns = 139
-                    m_layerPuck = 150
+                    m_threeNumberTop = 100
+                    m_fourNumberTop = 116
+                    m_fiveNumberArea = 138
+                    m_sixLineTop = 139
+                    m_outsideTop = 150
 
-                ' m_outsideRows is never set here, so it stays 0 on a European table. It is only
+                ' m_fiveNumberArea is never set here, so it stays 0 on a European table. It is only
                 ' read when the table is American.
                 Case Type.European
                     Me.Text = "European Roulette"
-                    m_layerPuckEuro = 157
+                    m_evenMoneyTop = 157
                     LoadData(DirectCast(Globals.RM.GetObject("RouletteEuro.dat"), String))
                     Me.Background = CType(Globals.RM.GetObject("RouletteEuroTable.png"), Bitmap)
                     m_shiftIndex = 6
                     m_totalNumbers = 37
-                    m_shiftColumn = 97
-                    m_numberRows = 111
-                    m_outsideColumns = 134
-                    m_layerPuck = 145
+                    m_threeNumberTop = 97
+                    m_fourNumberTop = 111
+                    m_sixLineTop = 134
+                    m_outsideTop = 145
             End Select
 
             m_wheel = New Casino.Roulette.Roulette(Me, m_settings.TableType)
@@ -277,8 +277,8 @@ Namespace Casino.TableGame
                 Case SpecialRule.Surrender
                     ' 37 is 00. On a zero, each even-money bet gives back half its stake. Example:
                     ' $10 on Red gives $5 back.
-                    If m_wheel.Number = 0 OrElse m_wheel.Number = 37 Then
-                        For area As Integer = m_layerPuckEuro To m_layerPuckEuro + 5
+                    If m_wheel.Number = 0 OrElse m_wheel.Number = Casino.Roulette.Roulette.DOUBLE_ZERO Then
+                        For area As Integer = m_evenMoneyTop To m_evenMoneyTop + 5
                             If BetAreas(area).Bet > 0 Then
                                 BetAreas(area).Result = New String() {"Surrender: $" & (BetAreas(area).Bet / 2).ToString("N2")}
                                 m_totalBet += BetAreas(area).Bet / 2
@@ -296,7 +296,7 @@ Namespace Casino.TableGame
                     ' A second zero while a bet is imprisoned loses it. The old prison areas are
                     ' cleared before this spin's even-money bets are locked.
                     If m_wheel.Number = 0 Then
-                        For area As Integer = 151 To 156
+                        For area As Integer = SPECIAL_LINE_TOP To SPECIAL_LINE_TOP + 5
                             '清除零號區的注
                             If BetAreas(area).Bet > 0 Then
                                 BetAreas(area).Bet = 0
@@ -306,7 +306,7 @@ Namespace Casino.TableGame
                         Next
 
                         '計算入獄的金額
-                        For area As Integer = m_layerPuckEuro To m_layerPuckEuro + 5
+                        For area As Integer = m_evenMoneyTop To m_evenMoneyTop + 5
                             If BetAreas(area).Bet > 0 Then
                                 BetLocked += BetAreas(area).Bet
                                 BetAreas(area).Result = New String() {"En Prison: $" & BetAreas(area).Bet.ToString("N2")}
@@ -327,7 +327,7 @@ Namespace Casino.TableGame
             m_chip.Location = New Point(BetAreas(keyLight).ChipLocation.X + 4, BetAreas(keyLight).ChipLocation.Y + 4)
             m_chip.Visible = True
 
-            If m_wheel.Number = 37 Then
+            If m_wheel.Number = Casino.Roulette.Roulette.DOUBLE_ZERO Then
                 number = " 00"
             Else
                 number = " " & m_wheel.Number
@@ -336,7 +336,7 @@ Namespace Casino.TableGame
             ' Combination areas list numbers each preceded by a space and separated by commas. The
             ' leading space stops " 1" matching inside " 11". The second test catches the last
             ' number, which has no trailing comma. Example: for 5, text ending in "2, 5" wins.
-            For area As Integer = m_totalNumbers To m_outsideColumns
+            For area As Integer = m_totalNumbers To m_sixLineTop
                 If BetAreas(area).Text.IndexOf(number & ",") > -1 OrElse _
                     BetAreas(area).Text.IndexOf(number, BetAreas(area).Text.Length - number.Length) > -1 Then
                     If BetAreas(area).Bet > 0 Then
@@ -345,13 +345,13 @@ Namespace Casino.TableGame
                 End If
             Next
 
-            ' The American five-number area (m_outsideRows) is one of the combinations above,
+            ' The American five-number area (m_fiveNumberArea) is one of the combinations above,
             ' so the loop pays it when one of its numbers comes, and only then.
 
             '列注(1-36)
             For area As Integer = 6 To 36 Step 3
                 If (m_wheel.Number >= area - 5 AndAlso m_wheel.Number <= area) Then
-                    keyLight = m_outsideColumns + (area - 6) \ 3
+                    keyLight = m_sixLineTop + (area - 6) \ 3
                     If BetAreas(keyLight).Bet > 0 Then
                         HandleWinning(keyLight)
                     End If
@@ -359,9 +359,9 @@ Namespace Casino.TableGame
             Next
 
             ' Outside bets all lose on 0 and 00.
-            If m_wheel.Number <> 0 AndAlso m_wheel.Number <> 37 Then
+            If m_wheel.Number <> 0 AndAlso m_wheel.Number <> Casino.Roulette.Roulette.DOUBLE_ZERO Then
                 '雙單
-                keyLight = m_layerPuck + m_shiftIndex + 8 + (m_wheel.Number Mod 2)
+                keyLight = m_outsideTop + m_shiftIndex + 8 + (m_wheel.Number Mod 2)
                 If BetAreas(keyLight).Bet > 0 Then
                     HandleWinning(keyLight)
                 End If
@@ -371,9 +371,9 @@ Namespace Casino.TableGame
 
                 '顏色
                 If Casino.Roulette.Roulette.IsBlack(m_settings.TableType, m_wheel.Number) Then
-                    keyLight = m_layerPuck + m_shiftIndex + 11 '黑
+                    keyLight = m_outsideTop + m_shiftIndex + 11 '黑
                 Else
-                    keyLight = m_layerPuck + m_shiftIndex + 10 '紅
+                    keyLight = m_outsideTop + m_shiftIndex + 10 '紅
                 End If
                 If BetAreas(keyLight).Bet > 0 Then
                     HandleWinning(keyLight)
@@ -382,9 +382,9 @@ Namespace Casino.TableGame
 
                 '大小
                 If m_wheel.Number <= 18 Then
-                    keyLight = m_layerPuck + m_shiftIndex + 6 '小
+                    keyLight = m_outsideTop + m_shiftIndex + 6 '小
                 Else
-                    keyLight = m_layerPuck + m_shiftIndex + 7
+                    keyLight = m_outsideTop + m_shiftIndex + 7
                 End If
                 If BetAreas(keyLight).Bet > 0 Then
                     HandleWinning(keyLight)
@@ -393,11 +393,11 @@ Namespace Casino.TableGame
 
                 '打注
                 If m_wheel.Number <= 12 Then
-                    keyLight = m_layerPuck
+                    keyLight = m_outsideTop
                 ElseIf m_wheel.Number <= 24 Then
-                    keyLight = m_layerPuck + 1
+                    keyLight = m_outsideTop + 1
                 Else
-                    keyLight = m_layerPuck + 2
+                    keyLight = m_outsideTop + 2
                 End If
 
                 If BetAreas(keyLight).Bet > 0 Then
@@ -406,11 +406,11 @@ Namespace Casino.TableGame
 
                 '行注(欄注)
                 If (m_wheel.Number - 1) Mod 3 = 0 Then
-                    keyLight = m_layerPuck + 3
+                    keyLight = m_outsideTop + 3
                 ElseIf (m_wheel.Number - 2) Mod 3 = 0 Then
-                    keyLight = m_layerPuck + 4
+                    keyLight = m_outsideTop + 4
                 Else
-                    keyLight = m_layerPuck + 5
+                    keyLight = m_outsideTop + 5
                 End If
 
                 If BetAreas(keyLight).Bet > 0 Then
@@ -491,17 +491,17 @@ Namespace Casino.TableGame
         ''' opposite sides so the colour can be read from position.
         ''' </summary>
         Private Sub WriteTable(ByVal number As Integer)
-            If number = 0 OrElse number = 37 Then
+            If number = 0 OrElse number = Casino.Roulette.Roulette.DOUBLE_ZERO Then
                 If number = 0 Then
-                    m_table.Add("0", Color.Green, HorizontalAlignment.Center)
+                    m_history.Add("0", Color.Green, HorizontalAlignment.Center)
                 Else
-                    m_table.Add("00", Color.Green, HorizontalAlignment.Center)
+                    m_history.Add("00", Color.Green, HorizontalAlignment.Center)
                 End If
             Else
                 If Casino.Roulette.Roulette.IsBlack(m_settings.TableType, number) Then
-                    m_table.Add(number.ToString(), Color.Yellow, HorizontalAlignment.Left)
+                    m_history.Add(number.ToString(), Color.Yellow, HorizontalAlignment.Left)
                 Else
-                    m_table.Add(number.ToString(), Color.Red, HorizontalAlignment.Right)
+                    m_history.Add(number.ToString(), Color.Red, HorizontalAlignment.Right)
                 End If
             End If
 
@@ -519,7 +519,7 @@ Namespace Casino.TableGame
 
             '將零區的注轉到outside
             If m_settings.SpecialRule = SpecialRule.EnPrison Then
-                For area As Integer = m_layerPuckEuro To m_layerPuckEuro + 5
+                For area As Integer = m_evenMoneyTop To m_evenMoneyTop + 5
                     If BetAreas(area).Bet > 0 AndAlso _
                         BetAreas(area).State = BetAreaState.Stand Then
                         shiftIndex = area - m_shiftIndex
@@ -579,7 +579,7 @@ Namespace Casino.TableGame
 
             If m_wheel.Number = 0 Then
                 number = "0"
-            ElseIf m_wheel.Number = 37 Then
+            ElseIf m_wheel.Number = Casino.Roulette.Roulette.DOUBLE_ZERO Then
                 number = "00"
             Else
                 number = m_wheel.Number.ToString
@@ -601,19 +601,19 @@ Namespace Casino.TableGame
 #End Region
 
         ''' <summary>
-        ''' Only one call-bet dialog exists at a time. InsideCommmon tells which one sent Result by
-        ''' checking m_betInsidePanel2 for Nothing, so the other one must be disposed and set to
+        ''' Only one call-bet dialog exists at a time. InsideCommon tells which one sent Result by
+        ''' checking m_neighbourBetDialog for Nothing, so the other one must be disposed and set to
         ''' Nothing first.
         ''' </summary>
         Private Sub m_btnAnnounceBet_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnAnnounceBet.Click
             If m_betInsidePanel Is Nothing Then
-                If m_betInsidePanel2 IsNot Nothing Then
-                    RemoveHandler m_betInsidePanel2.Result, AddressOf InsideCommmon
-                    m_betInsidePanel2.Dispose()
-                    m_betInsidePanel2 = Nothing
+                If m_neighbourBetDialog IsNot Nothing Then
+                    RemoveHandler m_neighbourBetDialog.Result, AddressOf InsideCommon
+                    m_neighbourBetDialog.Dispose()
+                    m_neighbourBetDialog = Nothing
                 End If
                 m_betInsidePanel = New AnnounceBetDialog(Me, Me.BetTotalMax)
-                AddHandler m_betInsidePanel.Result, AddressOf InsideCommmon
+                AddHandler m_betInsidePanel.Result, AddressOf InsideCommon
                 m_betInsidePanel.BetInput.Minimum = m_settings.BetInsideMin
                 m_betInsidePanel.BringToFront()
             Else
@@ -623,19 +623,19 @@ Namespace Casino.TableGame
         End Sub
 
         Private Sub m_btnNeighbourBet_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnNeighbourBet.Click
-            If m_betInsidePanel2 Is Nothing Then
+            If m_neighbourBetDialog Is Nothing Then
                 If m_betInsidePanel IsNot Nothing Then
-                    RemoveHandler m_betInsidePanel.Result, AddressOf InsideCommmon
+                    RemoveHandler m_betInsidePanel.Result, AddressOf InsideCommon
                     m_betInsidePanel.Dispose()
                     m_betInsidePanel = Nothing
                 End If
-                m_betInsidePanel2 = New NeighbourBetDialog(Me, BetAreas(0).BetMax)
-                AddHandler Me.m_betInsidePanel2.Result, AddressOf InsideCommmon
-                m_betInsidePanel2.BetAmount.Minimum = m_settings.BetInsideMin
-                m_betInsidePanel2.BringToFront()
+                m_neighbourBetDialog = New NeighbourBetDialog(Me, BetAreas(0).BetMax)
+                AddHandler Me.m_neighbourBetDialog.Result, AddressOf InsideCommon
+                m_neighbourBetDialog.BetAmount.Minimum = m_settings.BetInsideMin
+                m_neighbourBetDialog.BringToFront()
             Else
-                m_betInsidePanel2.Enabled = True
-                m_betInsidePanel2.Focus()
+                m_neighbourBetDialog.Enabled = True
+                m_neighbourBetDialog.Focus()
             End If
         End Sub
 
@@ -643,92 +643,92 @@ Namespace Casino.TableGame
         ''' Places every number from the active dialog. Numbers the bank cannot cover are skipped.
         ''' Each area is capped by CheckIfMaxLimit, and a result of 0 places nothing.
         ''' </summary>
-        Private Sub InsideCommmon()
+        Private Sub InsideCommon()
             InputPanel.Enabled = False
             Parent.Focus()
 
             Dim tempBank As Double = Bank
-            Dim m_data As AnnounceBetDialog.BetData
-            Dim col1 As Integer
+            Dim announceData As AnnounceBetDialog.BetData
+            Dim areaIndex As Integer
             Dim number As String
-            Dim b1, b2, b3 As Integer
+            Dim numberCount, doubledAt, stake As Integer
 
-            Dim m_data2 As NeighbourBetDialog.BetData
+            Dim neighbourData As NeighbourBetDialog.BetData
             Dim area, bet As Integer
 
-            If m_betInsidePanel2 Is Nothing Then
+            If m_neighbourBetDialog Is Nothing Then
                 If m_betInsidePanel.Outcome = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
 
-                m_data = CType(m_betInsidePanel.Data, AnnounceBetDialog.BetData)
+                announceData = CType(m_betInsidePanel.Data, AnnounceBetDialog.BetData)
 
-                For Each number In m_data.Numbers
-                    If m_data.Bet <= Bank Then
-                        b1 = number.Split(","c).Length
-                        bet = m_data.Bet
+                For Each number In announceData.Numbers
+                    If announceData.Bet <= Bank Then
+                        numberCount = number.Split(","c).Length
+                        bet = announceData.Bet
 
                         ' A single number is its own area index. For combinations, the search
                         ' start depends on how many numbers there are: 37 for two, 97 for three,
                         ' 111 for more. Scanning runs through area 133 and stops at the first area
                         ' whose text contains the entry.
-                        If b1 = 1 Then
-                            col1 = Integer.Parse(number)
+                        If numberCount = 1 Then
+                            areaIndex = Integer.Parse(number)
                         Else
-                            Select Case b1
+                            Select Case numberCount
                                 Case 2
-                                    col1 = 37
+                                    areaIndex = 37
                                 Case 3
-                                    col1 = 97
+                                    areaIndex = 97
                                 Case Else
-                                    col1 = 111
+                                    areaIndex = 111
                             End Select
 
-                            ' A "(x2)" suffix doubles the stake. The cut at b2 - 1 also drops the
+                            ' A "(x2)" suffix doubles the stake. The cut at doubledAt - 1 also drops the
                             ' space before it, so the remaining text matches area text.
-                            b2 = number.IndexOf("(x2)")
-                            If b2 > -1 Then
+                            doubledAt = number.IndexOf("(x2)")
+                            If doubledAt > -1 Then
                                 bet *= 2
-                                number = number.Substring(0, b2 - 1)
+                                number = number.Substring(0, doubledAt - 1)
                             End If
 
-                            For col1 = col1 To 133
-                                If BetAreas(col1).Text.IndexOf(number) > -1 Then
+                            For areaIndex = areaIndex To 133
+                                If BetAreas(areaIndex).Text.IndexOf(number) > -1 Then
                                     Exit For
                                 End If
                             Next
                         End If
 
-                        b3 = CheckIfMaxLimit(bet, BetAreas(col1))
+                        stake = CheckIfMaxLimit(bet, BetAreas(areaIndex))
 
                         ' The bank must cover the stake itself, doubled where the entry says so.
-                        If b3 > 0 AndAlso b3 <= Bank Then
+                        If stake > 0 AndAlso stake <= Bank Then
                             ' A chip sprite is created only on the first stake in an area. Later
                             ' stakes add to the same chip.
-                            If BetAreas(col1).Bet = 0 Then
-                                BetAreas(col1).Chip = New Sprite(TableChips, 4, BetAreas(col1).ChipLayer, Me)
-                                BetAreas(col1).Chip.Location = BetAreas(col1).ChipLocation
+                            If BetAreas(areaIndex).Bet = 0 Then
+                                BetAreas(areaIndex).Chip = New Sprite(TableChips, 4, BetAreas(areaIndex).ChipLayer, Me)
+                                BetAreas(areaIndex).Chip.Location = BetAreas(areaIndex).ChipLocation
                             End If
-                            BetAreas(col1).Bet += b3
-                            Bank = Bank - b3
-                            BetTotal = BetTotal + b3
+                            BetAreas(areaIndex).Bet += stake
+                            Bank = Bank - stake
+                            BetTotal = BetTotal + stake
                         End If
                     End If
                 Next
             Else
-                If Me.m_betInsidePanel2.Outcome = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
+                If Me.m_neighbourBetDialog.Outcome = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
 
-                m_data2 = CType(m_betInsidePanel2.Data, NeighbourBetDialog.BetData)
+                neighbourData = CType(m_neighbourBetDialog.Data, NeighbourBetDialog.BetData)
 
-                For Each area In m_data2.Numbers
-                    If m_data2.Bet <= Bank Then
-                        b3 = CheckIfMaxLimit(m_data2.Bet, BetAreas(area))
-                        If b3 > 0 Then
+                For Each area In neighbourData.Numbers
+                    If neighbourData.Bet <= Bank Then
+                        stake = CheckIfMaxLimit(neighbourData.Bet, BetAreas(area))
+                        If stake > 0 Then
                             If BetAreas(area).Bet = 0 Then
                                 BetAreas(area).Chip = New Sprite(TableChips, 4, BetAreas(area).ChipLayer, Me)
                                 BetAreas(area).Chip.Location = BetAreas(area).ChipLocation
                             End If
-                            BetAreas(area).Bet += b3
-                            Bank = Bank - b3
-                            BetTotal = BetTotal + b3
+                            BetAreas(area).Bet += stake
+                            Bank = Bank - stake
+                            BetTotal = BetTotal + stake
                         End If
                     End If
                 Next
@@ -755,8 +755,8 @@ Namespace Casino.TableGame
         ''' chip y, odds, then one more integer. Each line needs all nine fields, and a trailing
         ''' empty line would fail to parse. Width and height are stored one short, so 1 is added.
         ''' </summary>
-        Protected Sub LoadData(ByVal stream As String)
-            Dim lines() As String = stream.Split(Char.Parse(vbLf))
+        Protected Sub LoadData(ByVal data As String)
+            Dim lines() As String = data.Split(Char.Parse(vbLf))
             Dim areas(lines.Length - 1) As BetArea
             Dim col(7) As String
             For idx As Integer = 0 To lines.Length - 1
@@ -818,12 +818,12 @@ Namespace Casino.TableGame
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             m_wheel.Dispose()
-            m_table.Dispose()
+            m_history.Dispose()
             If m_betInsidePanel IsNot Nothing Then
                 m_betInsidePanel.Dispose()
             End If
-            If Me.m_betInsidePanel2 IsNot Nothing Then
-                Me.m_betInsidePanel2.Dispose()
+            If Me.m_neighbourBetDialog IsNot Nothing Then
+                Me.m_neighbourBetDialog.Dispose()
             End If
 
             For Each ctrl As Control In Me.Controls

@@ -69,7 +69,7 @@ Public Class DiceTests
 
             ' 5, 6 and 2 make a big 13.
             RollSicBo(game)
-            Dim dice() As Object = CType(Member(game, "m_RollTables"), Object())
+            Dim dice() As Object = CType(Member(game, "m_Dice"), Object())
             Assert.Equal({4, 5, 1}, dice.Select(Function(d) CInt(d.Index)))
             Assert.Equal(9960.0 + 10 + 45 + 30 + 10, game.Bank)
 

@@ -86,7 +86,7 @@ Namespace Casino.TableGame
         End Class
 
         ''' <summary>
-        ''' Values are indices into BetAreas and line numbers in the layout parsed by Roll. The
+        ''' Values are indices into BetAreas and line numbers in the layout parsed by LoadData. The
         ''' number groups are blocks of six in the order 4, 5, 6, 8, 9, 10, starting at 24, 30, 36,
         ''' 42, 48, 54, 60 and 66. CheckForWinners and DisplayComeDice add fixed offsets between
         ''' these blocks.
@@ -163,7 +163,7 @@ Namespace Casino.TableGame
 
         Private WithEvents tmrDiceRoll As System.Windows.Forms.Timer
         ''' <summary>
-        ''' These match the literal td.Index values 2 and 3 used when marking wins and losses.
+        ''' The frames of the chip strip that mark standing, won and lost bets.
         ''' </summary>
         Private Const ChipIndexStand As Integer = 1
         Private Const ChipIndexWin As Integer = 2
@@ -196,7 +196,7 @@ Namespace Casino.TableGame
 
         Protected Overrides Sub CheckForWinners()
             Dim LoseDice As Double
-            Dim LoseBetTotal As Double = 0D
+            Dim ReturnedTotal As Double = 0D
             Dim WinBetTotal As Double = 0D
             Dim i1 As Integer
             Dim WinBetValue As Double
@@ -210,12 +210,12 @@ Namespace Casino.TableGame
                 Next
                 Select Case RollingData.DiceTotal
                     Case 7, 11
-                        BetWinCheck(BetSpot.PassLine, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(BetSpot.PassLine, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(BetSpot.DontPass, LoseDice)
                         BetLoseCheck(BetSpot.DontPassOdds, LoseDice)
                         If RollingData.DiceTotal = 7 Then
                             For i1 = BetSpot.DontCome4 To BetSpot.DontCome10
-                                BetWinCheck(i1, WinBetTotal, LoseBetTotal)
+                                BetWinCheck(i1, WinBetTotal, ReturnedTotal)
                             Next
                             For i1 = BetSpot.Come4 To BetSpot.Come10
                                 BetLoseCheck(i1, LoseDice)
@@ -223,20 +223,20 @@ Namespace Casino.TableGame
                             ' On a come-out 7, don't-come odds are handed back rather than won.
                             For i1 = BetSpot.DontComeOdds4 To BetSpot.DontComeOdds10
                                 If BetAreas(i1).Bet > 0 Then
-                                    LoseBetTotal += BetAreas(i1).Bet
+                                    ReturnedTotal += BetAreas(i1).Bet
                                     BetAreas(i1).State = BetAreaState.Show
                                 End If
                             Next
                             ' On a come-out 7, come odds are handed back rather than lost.
                             For i1 = BetSpot.ComeOdds4 To BetSpot.ComeOdds10
                                 If BetAreas(i1).Bet > 0 Then
-                                    LoseBetTotal += BetAreas(i1).Bet
+                                    ReturnedTotal += BetAreas(i1).Bet
                                     BetAreas(i1).State = BetAreaState.Show
                                 End If
                             Next
                         End If
                     Case 2, 3
-                        BetWinCheck(BetSpot.DontPass, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(BetSpot.DontPass, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(BetSpot.PassLine, LoseDice)
                         BetLoseCheck(BetSpot.DontPassOdds, LoseDice)
                     ' A come-out 12 loses the pass line. Don't pass is neither won nor lost and
@@ -248,12 +248,12 @@ Namespace Casino.TableGame
                         ' Come-out on a point number: 48 + slot is the come bet on that number, 54
                         ' + slot its odds, 24 + slot the don't-come bet and 30 + slot its odds.
                         ' Come odds and don't-come odds are only handed back, not won or lost.
-                        BetWinCheck(48 + Get_DiceIndexNumber(), WinBetTotal, LoseBetTotal)
-                        LoseBetTotal += BetAreas(54 + Get_DiceIndexNumber()).Bet
-                        BetAreas(54 + Get_DiceIndexNumber()).State = BetAreaState.Show
-                        BetLoseCheck(24 + Get_DiceIndexNumber(), LoseDice)
-                        LoseBetTotal += BetAreas(30 + Get_DiceIndexNumber()).Bet
-                        BetAreas(30 + Get_DiceIndexNumber()).State = BetAreaState.Show
+                        BetWinCheck(BetSpot.Come4 + Get_DiceIndexNumber(), WinBetTotal, ReturnedTotal)
+                        ReturnedTotal += BetAreas(BetSpot.ComeOdds4 + Get_DiceIndexNumber()).Bet
+                        BetAreas(BetSpot.ComeOdds4 + Get_DiceIndexNumber()).State = BetAreaState.Show
+                        BetLoseCheck(BetSpot.DontCome4 + Get_DiceIndexNumber(), LoseDice)
+                        ReturnedTotal += BetAreas(BetSpot.DontComeOdds4 + Get_DiceIndexNumber()).Bet
+                        BetAreas(BetSpot.DontComeOdds4 + Get_DiceIndexNumber()).State = BetAreaState.Show
                         If BetAreas(BetSpot.PassLine).Bet > 0 Then
                             BetArea_Enable(BetSpot.PassLine, False)
                             BetAreas_EnablePassLineOdds()
@@ -286,10 +286,10 @@ Namespace Casino.TableGame
             Else
                 Select Case RollingData.DiceTotal
                     Case 7, 11
-                        BetWinCheck(BetSpot.Come, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(BetSpot.Come, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(BetSpot.DontCome, LoseDice)
                     Case 2, 3
-                        BetWinCheck(BetSpot.DontCome, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(BetSpot.DontCome, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(BetSpot.Come, LoseDice)
                     Case 12
                         BetArea_Enable(BetSpot.DontCome, True)
@@ -306,8 +306,8 @@ Namespace Casino.TableGame
                     Case 7
                         BetLoseCheck(BetSpot.PassLine, LoseDice)
                         BetLoseCheck(BetSpot.PassLineOdds, LoseDice)
-                        BetWinCheck(BetSpot.DontPass, WinBetTotal, LoseBetTotal)
-                        BetWinCheck(BetSpot.DontPassOdds, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(BetSpot.DontPass, WinBetTotal, ReturnedTotal)
+                        BetWinCheck(BetSpot.DontPassOdds, WinBetTotal, ReturnedTotal)
                     Case Else
                         If BetAreas(BetSpot.PassLine).Bet > 0 Then
                             BetAreas(BetSpot.PassLineOdds).Enabled = True
@@ -329,23 +329,23 @@ Namespace Casino.TableGame
                     Next
                 End If
                 ' i2 is used only in the point-number branch below.
-                Dim i2 As Integer = 24 + Get_DiceIndexNumber()
+                Dim i2 As Integer = BetSpot.DontCome4 + Get_DiceIndexNumber()
                 Select Case RollingData.DiceTotal
                     Case 7
                         For i1 = BetSpot.DontCome4 To BetSpot.DontComeOdds10
-                            BetWinCheck(i1, WinBetTotal, LoseBetTotal)
+                            BetWinCheck(i1, WinBetTotal, ReturnedTotal)
                         Next
                         For i1 = BetSpot.Come4 To BetSpot.ComeOdds10
                             BetLoseCheck(i1, LoseDice)
                         Next
                         For i1 = BetSpot.LayBet4 To BetSpot.LayBet10
-                            BetWinCheck(i1, WinBetTotal, LoseBetTotal)
+                            BetWinCheck(i1, WinBetTotal, ReturnedTotal)
                         Next
                         For i1 = BetSpot.BuyBet4 To BetSpot.BuyBet10
                             BetLoseCheck(i1, LoseDice)
                         Next
                         For i1 = BetSpot.PlaceLose4 To BetSpot.PlaceLose10
-                            BetWinCheck(i1, WinBetTotal, LoseBetTotal)
+                            BetWinCheck(i1, WinBetTotal, ReturnedTotal)
                         Next
                         For i1 = BetSpot.PlaceWin4 To BetSpot.PlaceWin10
                             BetLoseCheck(i1, LoseDice)
@@ -356,8 +356,8 @@ Namespace Casino.TableGame
                         ' and don't-pass settle.
                         If RollingData.Point = RollingData.DiceTotal Then
                             RollingData.ComeOutRoll = True
-                            BetWinCheck(BetSpot.PassLine, WinBetTotal, LoseBetTotal)
-                            BetWinCheck(BetSpot.PassLineOdds, WinBetTotal, LoseBetTotal)
+                            BetWinCheck(BetSpot.PassLine, WinBetTotal, ReturnedTotal)
+                            BetWinCheck(BetSpot.PassLineOdds, WinBetTotal, ReturnedTotal)
                             BetLoseCheck(BetSpot.DontPass, LoseDice)
                             BetLoseCheck(BetSpot.DontPassOdds, LoseDice)
                         End If
@@ -365,13 +365,13 @@ Namespace Casino.TableGame
                         ' sit at fixed offsets from it. For a 9, i2 = 28, so Come9 = 52, ComeOdds9
                         ' = 58, DontComeOdds9 = 34, LayBet9 = 40, PlaceLose9 = 46, BuyBet9 = 64
                         ' and PlaceWin9 = 70. Renumbering any group breaks this.
-                        BetWinCheck(i2 + 24, WinBetTotal, LoseBetTotal)
-                        BetWinCheck(i2 + 30, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(i2 + 24, WinBetTotal, ReturnedTotal)
+                        BetWinCheck(i2 + 30, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(i2, LoseDice)
                         BetLoseCheck(i2 + 6, LoseDice)
-                        BetWinCheck(i2 + 36, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(i2 + 36, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(i2 + 12, LoseDice)
-                        BetWinCheck(i2 + 42, WinBetTotal, LoseBetTotal)
+                        BetWinCheck(i2 + 42, WinBetTotal, ReturnedTotal)
                         BetLoseCheck(i2 + 18, LoseDice)
                 End Select
             End If
@@ -390,10 +390,10 @@ Namespace Casino.TableGame
                                 WinBetValue = .Bet
                             End If
                             .State = BetAreaState.Show
-                            .Chip.Index = 2
+                            .Chip.Index = ChipIndexWin
                             .Result = New String() {"Bet Win: $ " & WinBetValue.ToString("N2")}
                             WinBetTotal += WinBetValue
-                            LoseBetTotal += .Bet
+                            ReturnedTotal += .Bet
                         End With
                     Case Else
                         BetLoseCheck(BetSpot.Field, LoseDice)
@@ -402,14 +402,14 @@ Namespace Casino.TableGame
             ' Big 6 and Big 8 win on their number and lose on 7. Any other total leaves them
             ' standing.
             If RollingData.DiceTotal = 6 Then
-                BetWinCheck(BetSpot.Big6, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.Big6, WinBetTotal, ReturnedTotal)
             ElseIf RollingData.DiceTotal = 7 Then
                 BetLoseCheck(BetSpot.Big6, LoseDice)
             ElseIf BetAreas(BetSpot.Big6).Bet > 0 Then
                 BetArea_Enable(BetSpot.Big6, True)
             End If
             If RollingData.DiceTotal = 8 Then
-                BetWinCheck(BetSpot.Big8, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.Big8, WinBetTotal, ReturnedTotal)
             ElseIf RollingData.DiceTotal = 7 Then
                 BetLoseCheck(BetSpot.Big8, LoseDice)
             ElseIf BetAreas(BetSpot.Big8).Bet > 0 Then
@@ -423,7 +423,7 @@ Namespace Casino.TableGame
                         ' Equal face indices mean the number came the hard way. The same total
                         ' rolled any other way loses.
                         If tdDices(DiceIndexLeft).Index = tdDices(DiceIndexRight).Index Then
-                            BetWinCheck(i1, WinBetTotal, LoseBetTotal)
+                            BetWinCheck(i1, WinBetTotal, ReturnedTotal)
                         Else
                             BetLoseCheck(i1, LoseDice)
                         End If
@@ -434,47 +434,47 @@ Namespace Casino.TableGame
             Next
             ' Horn, any craps and any seven are one-roll bets, so every throw settles them.
             If RollingData.DiceTotal = 2 Then
-                BetWinCheck(BetSpot.Horn2, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.Horn2, WinBetTotal, ReturnedTotal)
             Else
                 BetLoseCheck(BetSpot.Horn2, LoseDice)
             End If
             If RollingData.DiceTotal = 3 Then
-                BetWinCheck(BetSpot.Horn3, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.Horn3, WinBetTotal, ReturnedTotal)
             Else
                 BetLoseCheck(BetSpot.Horn3, LoseDice)
             End If
             If RollingData.DiceTotal = 11 Then
-                BetWinCheck(BetSpot.Horn11, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.Horn11, WinBetTotal, ReturnedTotal)
             Else
                 BetLoseCheck(BetSpot.Horn11, LoseDice)
             End If
             If RollingData.DiceTotal = 12 Then
-                BetWinCheck(BetSpot.Horn12, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.Horn12, WinBetTotal, ReturnedTotal)
             Else
                 BetLoseCheck(BetSpot.Horn12, LoseDice)
             End If
             Select Case RollingData.DiceTotal
                 Case 2, 3, 12
-                    BetWinCheck(BetSpot.AnyCraps, WinBetTotal, LoseBetTotal)
+                    BetWinCheck(BetSpot.AnyCraps, WinBetTotal, ReturnedTotal)
                 Case Else
                     BetLoseCheck(BetSpot.AnyCraps, LoseDice)
             End Select
             If RollingData.DiceTotal = 7 Then
-                BetWinCheck(BetSpot.AnySevens, WinBetTotal, LoseBetTotal)
+                BetWinCheck(BetSpot.AnySevens, WinBetTotal, ReturnedTotal)
             Else
                 BetLoseCheck(BetSpot.AnySevens, LoseDice)
             End If
             ' Stake that was neither handed back nor lost stays on the table and is carried
             ' forward as the new BetTotal. For example, BetLocked 0 and BetTotal 30, with 10
             ' handed back and 5 lost, leaves both at 15.
-            BetLocked += (BetTotal - LoseBetTotal - LoseDice)
+            BetLocked += (BetTotal - ReturnedTotal - LoseDice)
             BetTotal = BetLocked
             ResultInfo = New String() {"Win: $" & WinBetTotal.ToString("N2"), "Lose: $" & LoseDice.ToString("N2")}
             ' The bank gets winnings plus returned stakes. Lost stakes, collected in LoseDice,
             ' never come back.
-            Bank += WinBetTotal + LoseBetTotal
+            Bank += WinBetTotal + ReturnedTotal
         End Sub
-        Private Sub BetWinCheck(ByVal BetAreaIndex As Integer, ByRef WinBetTotal As Double, ByRef DiceLoseTotal As Double)
+        Private Sub BetWinCheck(ByVal BetAreaIndex As Integer, ByRef WinBetTotal As Double, ByRef ReturnedTotal As Double)
             Dim WinBetValue As Double
             With BetAreas(BetAreaIndex)
                 If .Bet > 0 Then
@@ -487,11 +487,10 @@ Namespace Casino.TableGame
                     Else
                         WinBetValue = .Bet * .Odds
                     End If
-                    ' Callers pass LoseBetTotal here, so a winning stake is handed back to the
-                    ' bank along with the win.
-                    DiceLoseTotal += .Bet
+                    ' A winning stake is handed back to the bank along with the win.
+                    ReturnedTotal += .Bet
                     .State = BetAreaState.Show
-                    .Chip.Index = 2
+                    .Chip.Index = ChipIndexWin
                     WinBetTotal += WinBetValue
                     .Result = New String() {"Bet win: $ " & WinBetValue.ToString("N2")}
                 End If
@@ -503,7 +502,7 @@ Namespace Casino.TableGame
                     .State = BetAreaState.Show
                     .Result = New String() {"Lose: $" & .Bet}
                     DiceLoseTotal += .Bet
-                    .Chip.Index = 3
+                    .Chip.Index = ChipIndexLose
                 End If
             End With
         End Sub
@@ -629,7 +628,7 @@ Namespace Casino.TableGame
                     ' The come number is 48 + slot and its odds 6 further on. Subtracting 24 gives
                     ' the matching don't-come number. For example, a 5 gives Come5 49 and
                     ' ComeOdds5 55, or DontCome5 25 and DontComeOdds5 31.
-                    i = 48 + Get_DiceIndexNumber()
+                    i = BetSpot.Come4 + Get_DiceIndexNumber()
                     If BetAreas(BetSpot.Come).Bet > 0 Then
                         With BetAreas(i)
                             .Bet = BetAreas(BetSpot.Come).Bet
@@ -669,14 +668,14 @@ Namespace Casino.TableGame
                     End If
             End Select
         End Sub
-        Private Sub Roll(ByVal Dice As String)
+        Private Sub LoadData(ByVal data As String)
             Dim AreaLine() As String
             Dim TmpBetArea As BetArea
             ' One bet area per text line, and line i becomes BetAreas(i), so line order must
             ' follow BetSpot. Values with no name, such as 18 and 21, still take a line.
-            ReDim BetAreas(Dice.Split(ControlChars.Lf).Length - 1)
-            For i As Integer = 0 To Dice.Split(ControlChars.Lf).Length - 1
-                AreaLine = Dice.Split(ControlChars.Lf)(i).Split("|"c)
+            ReDim BetAreas(data.Split(ControlChars.Lf).Length - 1)
+            For i As Integer = 0 To data.Split(ControlChars.Lf).Length - 1
+                AreaLine = data.Split(ControlChars.Lf)(i).Split("|"c)
 
                 ' A line with five fields is a click area only. Any other line must have at least
                 ' ten fields, or the indexing below throws.
@@ -704,7 +703,7 @@ Namespace Casino.TableGame
                         TmpBetArea.BetMin = MySettings.BetFreeOddsMin
                     ElseIf i >= BetSpot.ComeOdds4 AndAlso i <= BetSpot.ComeOdds10 Then
                         TmpBetArea.BetMin = MySettings.BetFreeOddsMin
-                    ElseIf i >= 12 AndAlso i <= 23 Then
+                    ElseIf i >= BetSpot.Hardway4 AndAlso i <= BetSpot.AnySevens Then
                         TmpBetArea.BetMin = MySettings.BetPropositionMin
                     Else
                         TmpBetArea.BetMin = MySettings.BetTotalMin
@@ -715,7 +714,6 @@ Namespace Casino.TableGame
         End Sub
 
         Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
-            Dim curBank As Double = Bank
             Dim oldTableChips As Bitmap
             ' Buy and lay chips are drawn from their own bitmaps. The table image is swapped only
             ' while the base class handles the click.

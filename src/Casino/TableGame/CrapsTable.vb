@@ -58,7 +58,7 @@ Namespace Casino.TableGame
             tmrDiceRoll = New System.Windows.Forms.Timer()
             tmrDiceRoll.Interval = 80
 
-            Roll(CType(RM.GetObject("Craps.dat"), String))
+            LoadData(CType(RM.GetObject("Craps.dat"), String))
             RollingData.ComeOutRoll = True
             BetAreas_SetComeOutRoll()
             DisplayPointDice()

@@ -9,15 +9,15 @@ Namespace Casino.TableGame
         Private Const fMsgBoxTextMarginY As Integer = 1
         Private Const TICKS_BEFORE_STOPPED As Integer = 3
 
-        Private m_iWaiting4Ticks As Integer
-        Private m_RollTables() As Sprite
+        Private m_iTicksToWait As Integer
+        Private m_Dice() As Sprite
         Private m_Randoms() As Random
         Private m_oResults As ResultHistoryPanel
         Private m_oSettings As Settings
         Private m_sndRoll As SoundEffect
         Private m_brshFill As SolidBrush
         Private m_fWins As Double
-        Private m_fLoss As Double
+        Private m_fReturned As Double
         Private m_iTickCount As Integer
 #End Region
 
@@ -38,11 +38,11 @@ Namespace Casino.TableGame
             Me.Background = CType(RM.GetObject("SicBoTable.png"), Bitmap)
 
             Dim dice As Bitmap = CType(RM.GetObject("Dice.png"), Bitmap)
-            ReDim Me.m_RollTables(2)
+            ReDim Me.m_Dice(2)
             ReDim Me.m_Randoms(2)
             For i As Integer = 0 To 2
-                Me.m_RollTables(i) = New Sprite(dice, 6, 2, Me)
-                Me.m_RollTables(i).Location = New Point(96 + 20 * i, 170)
+                Me.m_Dice(i) = New Sprite(dice, 6, 2, Me)
+                Me.m_Dice(i).Location = New Point(96 + 20 * i, 170)
                 Me.m_Randoms(i) = New Random()
             Next
 
@@ -52,7 +52,7 @@ Namespace Casino.TableGame
 
             Me.m_tmrRoll = New Timer()
             Me.m_tmrRoll.Interval = 100
-            Me.m_iWaiting4Ticks = TICKS_BEFORE_STOPPED
+            Me.m_iTicksToWait = TICKS_BEFORE_STOPPED
             Me.m_sndRoll = New SoundEffect("SicBoDice.wav")
 
             Me.LoadData(CType(RM.GetObject("SicBo.dat"), String))
@@ -93,7 +93,7 @@ Namespace Casino.TableGame
 
         Protected Overrides Sub CheckForWinners()
             m_fWins = 0
-            m_fLoss = 0
+            m_fReturned = 0
 
             ' Every ShowWinningSpots call below paints with this brush, so it must exist before
             ' them and is disposed only after the last one.
@@ -102,7 +102,7 @@ Namespace Casino.TableGame
             ' index.
             Dim iHits(5) As Integer
             For r As Integer = 0 To 2
-                iHits(Me.m_RollTables(r).Index) += 1
+                iHits(Me.m_Dice(r).Index) += 1
             Next
 
             'Triple 1|2|3|4|5|6
@@ -146,7 +146,7 @@ Namespace Casino.TableGame
                 j = 0
                 ' Strip indexes are zero based, hence the +1 per die. Without a triple the total
                 ' runs 4 to 17.
-                Dim total As Integer = Me.m_RollTables(0).Index + 1 + Me.m_RollTables(1).Index + 1 + Me.m_RollTables(2).Index + 1
+                Dim total As Integer = Me.m_Dice(0).Index + 1 + Me.m_Dice(1).Index + 1 + Me.m_Dice(2).Index + 1
                 If total <= 10 Then
 
                     'Small
@@ -199,15 +199,15 @@ Namespace Casino.TableGame
                 End If
             Next
 
-            ' m_fLoss holds the stakes on winning areas, so BetTotal minus it is the stake lost on
+            ' m_fReturned holds the stakes on winning areas, so BetTotal minus it is the stake lost on
             ' losing areas.
-            Me.ResultInfo = New String() {"Win: $" & m_fWins.ToString("N0"), "Lose: $" & (Me.BetTotal - m_fLoss).ToString("N0")}
+            Me.ResultInfo = New String() {"Win: $" & m_fWins.ToString("N0"), "Lose: $" & (Me.BetTotal - m_fReturned).ToString("N0")}
 
             m_brshFill.Dispose()
 
             ' Adds payouts plus returned stakes of winning bets; losing stakes are not taken off
             ' here. E.g. 10 at odds 5 adds 60.
-            Me.Bank += (m_fWins + m_fLoss)
+            Me.Bank += (m_fWins + m_fReturned)
         End Sub
 
         ''' <summary>
@@ -223,7 +223,7 @@ Namespace Casino.TableGame
                     .Chip.Index = 2
 
                     m_fWins += j
-                    m_fLoss += .Bet
+                    m_fReturned += .Bet
 
                     .Result = New String() {"Bet win: $" & j.ToString("N0")}
                 End If
@@ -238,18 +238,18 @@ Namespace Casino.TableGame
             'Roll
             For i As Integer = 0 To 2
                 ' Next excludes its upper bound, so each die gets index 0 to 5.
-                Me.m_RollTables(i).Index = Me.m_Randoms(i).Next(0, 6)
+                Me.m_Dice(i).Index = Me.m_Randoms(i).Next(0, 6)
             Next
 
             m_iTickCount += 1
 
             ' The faces drawn on this last tick are the result; Update flushes pending painting
             ' before scoring.
-            If m_iTickCount > m_iWaiting4Ticks Then
+            If m_iTickCount > m_iTicksToWait Then
                 Me.Update()
                 Me.m_tmrRoll.Enabled = False
-                Me.ShowResult(Me.m_RollTables(0).Index + 1, _
-                Me.m_RollTables(1).Index + 1, Me.m_RollTables(2).Index + 1)
+                Me.ShowResult(Me.m_Dice(0).Index + 1, _
+                Me.m_Dice(1).Index + 1, Me.m_Dice(2).Index + 1)
                 Me.CheckForWinners()
 
                 Me.DisplayWinners()
@@ -294,14 +294,14 @@ Namespace Casino.TableGame
             Next
         End Sub
 
-        Protected Sub LoadData(ByVal stream As String)
+        Protected Sub LoadData(ByVal data As String)
             Dim i As Integer
 
             Dim arrBets() As BetArea
             ' One bet area per line-feed row; each row needs at least eight '|' fields, four of
             ' them the rectangle, whose width and height get 1 added. A trailing line feed makes
             ' an empty row that fails to parse.
-            Dim rows() As String = stream.Split(Chr(&HA))
+            Dim rows() As String = data.Split(ControlChars.Lf)
             ReDim arrBets(rows.Length - 1)
 
             Dim vals(6) As String

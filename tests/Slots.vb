@@ -57,7 +57,7 @@ Public Class SlotTests
             Assert.True(Enabled(game, 3))
             Assert.False(CType(Member(game, "m_tmrCellFlash"), Timer).Enabled)
             SpinTo(game, Keys.S, 1, 3, 4)
-            Assert.Equal("18", CType(Member(game, "m_backgrounds"), Object())(1).Text)
+            Assert.Equal("18", CType(Member(game, "m_counters"), Object())(1).Text)
             Assert.Equal(4 + 18 - 1, Credits(game))
 
             ' Bet Max bets three and spins; Collect returns credits and bet to the bank.

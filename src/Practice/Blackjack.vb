@@ -32,7 +32,7 @@ Namespace Practice
             MyBase.New(Blackjack.Prefix, frmLimits.LimitsType.Table, limit, bank)
 
             ' This value is written as the first byte of every saved file.
-            Version = &H1
+            Version = FileVersion
             Cursor.Current = Cursors.WaitCursor
 
             Bounds = New Rectangle(Location.X, Location.Y, Width + 8, Height)
@@ -322,7 +322,7 @@ Namespace Practice
             m_pnlSettings.Top = -m_vsbMain.Value
         End Sub
 
-        Private Sub pnlSettings_EnabledChanged() Handles MyBase.InputPanelEnabledChanged
+        Private Sub inpMain_EnabledChanged() Handles MyBase.InputPanelEnabledChanged
             If inpMain.Enabled Then
                 ' The height check keeps the soft keyboard's height from being applied twice.
                 ' Maximum grows by that height so the bottom rows can still scroll into view above
@@ -361,8 +361,6 @@ Namespace Practice
 
             ' Opening and reading the file happen outside the Try, so a missing or locked file is
             ' not turned into the message below.
-            Dim fi As New System.IO.FileInfo(filename)
-            Dim intFileLength As Integer = fi.Length()
             Dim fs As New System.IO.FileStream(filename, System.IO.FileMode.Open)
             Dim br As New System.IO.BinaryReader(fs)
             Dim dat() As Byte = br.ReadBytes(fs.Length)
@@ -376,7 +374,7 @@ Namespace Practice
                 Dim bytCurrentVersion As Byte = dat(0)
                 intDataPos += 1
 
-                Dim controls As Windows.Forms.Control
+                Dim ctrl As Windows.Forms.Control
                 Dim controlType As System.Type
                 ' Surrender and double-from are read before the peek and double-to that limit them,
                 ' so the full surrender list and the widest double-from range are set first.
@@ -386,25 +384,25 @@ Namespace Practice
                 ' Controls collection, skipping labels. Adding, removing or re-parenting a check
                 ' box, combo box or numeric up-down here changes the layout, and files saved
                 ' before the change load into the wrong controls.
-                For Each controls In m_pnlSettings.Controls
-                    controlType = controls.GetType
+                For Each ctrl In m_pnlSettings.Controls
+                    controlType = ctrl.GetType
                     Select Case True
                         Case controlType Is GetType(CheckBox)
                             ' Any nonzero byte reads as checked. A file shorter than the layout
                             ' throws here or below and is reported as corrupt. Extra trailing
                             ' bytes are ignored.
-                            DirectCast(controls, CheckBox).Checked = BitConverter.ToBoolean(dat, intDataPos)
+                            DirectCast(ctrl, CheckBox).Checked = BitConverter.ToBoolean(dat, intDataPos)
                             intDataPos += 1
                         Case controlType Is GetType(ComboBox)
                             ' Loading the peek combo after the surrender combo can move surrender
                             ' from Early to Late, as choosing "Does not peek" does.
-                            DirectCast(controls, ComboBox).SelectedIndex = dat(intDataPos)
+                            DirectCast(ctrl, ComboBox).SelectedIndex = dat(intDataPos)
                             intDataPos += 1
                         Case controlType Is GetType(NumericUpDown)
                             ' Assigning a value outside the control's Minimum/Maximum throws,
                             ' which ends the load through the Catch. Controls set before that
                             ' point keep their loaded values.
-                            DirectCast(controls, NumericUpDown).Value = BitConverter.ToInt32(dat, intDataPos)
+                            DirectCast(ctrl, NumericUpDown).Value = BitConverter.ToInt32(dat, intDataPos)
                             intDataPos += 4
                     End Select
                 Next
@@ -439,25 +437,25 @@ Namespace Practice
             'Version
             bw.Write(Version)
 
-            Dim controls As Windows.Forms.Control
+            Dim ctrl As Windows.Forms.Control
             Dim controlType As System.Type
             ' Each check box takes 1 byte, each combo box index 1 byte, and each numeric up-down a
             ' 4-byte Int32. The controls created in this class give 7 + 5 + 7 × 4 = 40 bytes after
             ' the version byte. The base controls moved into the panel add to that if they are of
             ' these types.
-            For Each controls In m_pnlSettings.Controls
-                controlType = controls.GetType
+            For Each ctrl In m_pnlSettings.Controls
+                controlType = ctrl.GetType
                 Select Case True
                     Case controlType Is GetType(CheckBox)
-                        bw.Write(DirectCast(controls, CheckBox).Checked)
+                        bw.Write(DirectCast(ctrl, CheckBox).Checked)
                     Case controlType Is GetType(ComboBox)
                         ' An index above 255, or -1 when nothing is selected, makes Convert.ToByte
                         ' throw, and the file is left partly written.
-                        bw.Write(Convert.ToByte(DirectCast(controls, ComboBox).SelectedIndex))
+                        bw.Write(Convert.ToByte(DirectCast(ctrl, ComboBox).SelectedIndex))
                     Case controlType Is GetType(NumericUpDown)
                         ' Convert.ToInt32 rounds, so any fractional value is not kept. The
                         ' controls here use whole numbers only.
-                        bw.Write(Convert.ToInt32(DirectCast(controls, NumericUpDown).Value))
+                        bw.Write(Convert.ToInt32(DirectCast(ctrl, NumericUpDown).Value))
                 End Select
             Next
             bw.Close()

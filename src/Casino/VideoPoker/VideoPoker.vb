@@ -102,7 +102,7 @@ Namespace Casino.VideoPoker
     rowNo = -1
     Select Case evaluation.Ranking
       Case Poker.Rank.OnePair
-        If evaluation.Cards(0).FaceValue = FaceValue.Ace OrElse evaluation.Cards(0).FaceValue >= 10 Then
+        If evaluation.Cards(0).FaceValue = FaceValue.Ace OrElse evaluation.Cards(0).FaceValue >= FaceValue.Ten Then
           rowNo = 8
         End If
       Case Poker.Rank.TwoPair
@@ -132,7 +132,7 @@ Namespace Casino.VideoPoker
     Select Case evaluation.Ranking
       Case Poker.Rank.OnePair
         ' Same table as tens or better, but a pair needs face value 11 or more, or an ace.
-        If evaluation.Cards(0).FaceValue = FaceValue.Ace OrElse evaluation.Cards(0).FaceValue >= 11 Then
+        If evaluation.Cards(0).FaceValue = FaceValue.Ace OrElse evaluation.Cards(0).FaceValue >= FaceValue.Jack Then
           rowNo = 8
         End If
       Case Poker.Rank.TwoPair
@@ -311,11 +311,10 @@ Namespace Casino.VideoPoker
             ranking = Poker.Rank.ThreeOfaKind
             Array.Copy(twoArray, 0, sortedCards, 0, 2)
             Array.Copy(sorted, 0, sortedCards, 2, 3)
-            ' Despite the name, this only tests that the non-deuce cards share one suit.
-            Dim straightFlush As Boolean = True
+            Dim sameSuit As Boolean = True
             For z As Integer = 1 To sorted.Length - 1
               If sorted(0).Suit <> sorted(z).Suit Then
-                straightFlush = False
+                sameSuit = False
                 Exit For
               End If
             Next
@@ -323,26 +322,26 @@ Namespace Casino.VideoPoker
             ' With an ace on top, the lowest card at 10 or more fits an ace-high run. Otherwise
             ' the second card at 5 or less fits an ace-low run.
             If sorted(0).FaceValue = FaceValue.Ace Then
-              straightLowHigh = sorted(sorted.Length - 1).FaceValue >= 10
+              straightLowHigh = sorted(sorted.Length - 1).FaceValue >= FaceValue.Ten
               If Not straightLowHigh Then
-                straightLowHigh = sorted(1).FaceValue <= 5
+                straightLowHigh = sorted(1).FaceValue <= FaceValue.Five
               End If
             Else
               ' Example: 9, 7, 6 gives diff 3, a straight; five ranks span a diff of 4 at most.
               Dim diff As Integer = sorted(0).FaceValue - sorted(sorted.Length - 1).FaceValue
               straightLowHigh = (diff <= 4 AndAlso diff >= 1)
             End If
-            If Not straightLowHigh AndAlso Not straightFlush Then
+            If Not straightLowHigh AndAlso Not sameSuit Then
               Exit Select
             Else
-              If straightFlush And straightLowHigh Then
-                If sorted(sorted.Length - 1).FaceValue >= 10 Then
+              If sameSuit And straightLowHigh Then
+                If sorted(sorted.Length - 1).FaceValue >= FaceValue.Ten Then
                   ranking = Poker.Rank.RoyalFlush
                 Else
                   ranking = Poker.Rank.StraightFlush
                 End If
               ElseIf ranking < Poker.Rank.Flush Then
-                If straightFlush Then
+                If sameSuit Then
                   ranking = Poker.Rank.Flush
                 Else
                   ranking = Poker.Rank.Straight
@@ -370,25 +369,25 @@ Namespace Casino.VideoPoker
           If sorted(0).FaceValue = sorted(1).FaceValue Then
             ranking = Poker.Rank.FiveOfaKind
           Else
-            Dim straightFlush As Boolean = True
+            Dim sameSuit As Boolean = True
             For z As Integer = 1 To sorted.Length - 1
               If sorted(0).Suit <> sorted(z).Suit Then
-                straightFlush = False
+                sameSuit = False
                 Exit For
               End If
             Next
             Dim straightLowHigh As Boolean = False
             If sorted(0).FaceValue = FaceValue.Ace Then
-              straightLowHigh = sorted(sorted.Length - 1).FaceValue >= 10
+              straightLowHigh = sorted(sorted.Length - 1).FaceValue >= FaceValue.Ten
               If Not straightLowHigh Then
-                straightLowHigh = sorted(1).FaceValue <= 5
+                straightLowHigh = sorted(1).FaceValue <= FaceValue.Five
               End If
             Else
               Dim diff As Integer = sorted(0).FaceValue - sorted(sorted.Length - 1).FaceValue
               straightLowHigh = (diff <= 4 AndAlso diff >= 1)
             End If
-            If straightFlush And straightLowHigh Then
-              If sorted(sorted.Length - 1).FaceValue >= 10 Then
+            If sameSuit And straightLowHigh Then
+              If sorted(sorted.Length - 1).FaceValue >= FaceValue.Ten Then
                 ranking = Poker.Rank.RoyalFlush
               Else
                 ranking = Poker.Rank.StraightFlush
@@ -433,18 +432,18 @@ Namespace Casino.VideoPoker
         rowNo = 3
       Case Poker.Rank.RoyalFlush
         ' Only a royal with no deuces reaches row 0. Every wild royal lands on row 2.
-        Dim nextSuitSame As Boolean = False
+        Dim naturalRoyal As Boolean = False
         If deuceCount = 0 Then
-          nextSuitSame = True
+          naturalRoyal = True
         ElseIf deuceCount = 1 Then
           For b As Integer = 0 To 3
             If sortedCards(b).FaceValue <> sortedCards(b + 1).FaceValue + 1 Then
-              nextSuitSame = False
+              naturalRoyal = False
               Exit For
             End If
           Next
         End If
-        If nextSuitSame Then
+        If naturalRoyal Then
           rowNo = 0
         Else
           rowNo = 2

@@ -69,7 +69,7 @@ Public NotInheritable Class SinglePayLine
 
     Private Const NUMBERS As String = "0123456789"
 
-    Private ReadOnly m_reelIndicies() As Integer
+    Private ReadOnly m_reelIndices() As Integer
 
     ' GRAPHICS
 
@@ -79,9 +79,9 @@ Public NotInheritable Class SinglePayLine
     ' IMAGELISTS
 
     Private m_imageStrips() As Sprite
-    Private m_holdImageStrip As ClickState2
+    Private m_holdImageStrip As HoldState
 
-    Private m_backgrounds() As ClickableLabel
+    Private m_counters() As ClickableLabel
 
     ' RECTANGLES
 
@@ -113,8 +113,8 @@ Public NotInheritable Class SinglePayLine
     ''' The cell last highlighted by the two-argument DrawPayTable, which erases it on its next
     ''' call. An X of -1 means there is nothing to erase.
     ''' </summary>
-    Private m_tmrPayTablePrevY As Integer
-    Private m_tmrPayTablePrevX As Integer
+    Private m_payTablePrevY As Integer
+    Private m_payTablePrevX As Integer
 
 #End Region
 
@@ -165,17 +165,17 @@ Public NotInheritable Class SinglePayLine
         Dim digits As Bitmap = CType(RM.GetObject("SlotDigits.png"), Bitmap)
         Dim widths() As Integer = {7, 7, 7, 7, 7, 7, 7, 7, 7, 7}
         Dim places() As Point = {New Point(8, 158), New Point(176, 194), New Point(8, 194)}
-        ReDim m_backgrounds(2)
+        ReDim m_counters(2)
         For i As Integer = 0 To 2
-            m_backgrounds(i) = New ClickableLabel(digits, 3, Me, places(i), 56, NUMBERS, widths)
-            m_backgrounds(i).Alignment = HorizontalAlignment.Right
-            m_backgrounds(i).Text = "0"
+            m_counters(i) = New ClickableLabel(digits, 3, Me, places(i), 56, NUMBERS, widths)
+            m_counters(i).Alignment = HorizontalAlignment.Right
+            m_counters(i).Text = "0"
         Next
 
         ' The pay table's columns stand over the reels.
         m_reelPoint = New Point() {New Point(75, 4), New Point(105, 4), New Point(135, 4)}
         m_reelClickableArea = ReelArea
-        m_tmrPayTablePrevX = -1
+        m_payTablePrevX = -1
         m_sound = New SoundEffect("SlotCoin.wav")
 
         If settings.Type = Settings.SlotType.LuckySevens Then
@@ -237,28 +237,28 @@ Public NotInheritable Class SinglePayLine
         If GameState = State.GameOver Then
 
             GameState = State.Bet
-            m_backgrounds(1).Text = "0"
+            m_counters(1).Text = "0"
 
         End If
 
         ' Hit-tests every strip except the last; the coin slot (strip 4) is pressed through
         ' m_reelClickableArea instead. Index 2 marks a disabled button, 1 pressed, 0 released.
-        Dim iReel As Integer = 0
+        Dim button As Integer = 0
         Do
 
-            Dim rctReel As Rectangle = m_imageStrips(iReel).Rect
+            Dim buttonBounds As Rectangle = m_imageStrips(button).Rect
 
-            If rctReel.Contains(e.X, e.Y) AndAlso m_imageStrips(iReel).Index <> 2 Then
+            If buttonBounds.Contains(e.X, e.Y) AndAlso m_imageStrips(button).Index <> 2 Then
 
-                m_holdImageStrip = New ClickState2(iReel)
+                m_holdImageStrip = New HoldState(button)
                 m_imageStrips(m_holdImageStrip.Index).Index = 1
 
                 SoundPlayClick()
 
             End If
 
-            iReel += 1
-        Loop Until iReel = m_imageStrips.Length - 1
+            button += 1
+        Loop Until button = m_imageStrips.Length - 1
 
         ' With no button held, a tap on the reel area starts a coin-slot press, which OnMouseUp
         ' turns into MoreMax.
@@ -274,7 +274,7 @@ Public NotInheritable Class SinglePayLine
 
                 If Bank >= Bet Then
 
-                    m_holdImageStrip = New ClickState2(4)
+                    m_holdImageStrip = New HoldState(4)
                     m_imageStrips(4).Index = 0
                     m_imageStrips(4).Visible = True
                 Else
@@ -432,7 +432,7 @@ Public NotInheritable Class SinglePayLine
         Credits += (betAmount \ m_settings.CoinValue)
         Bank -= betAmount
 
-        m_backgrounds(0).Text = Credits.ToString
+        m_counters(0).Text = Credits.ToString
 
         ' New credits re-enable More, and Bet Max once Credits cover MaxBet. Collect always
         ' becomes available.
@@ -519,7 +519,7 @@ Public NotInheritable Class SinglePayLine
 
             SoundPlayWin()
 
-            m_backgrounds(1).Text = winAmount.ToString
+            m_counters(1).Text = winAmount.ToString
 
             Credits += winAmount
 
@@ -530,7 +530,7 @@ Public NotInheritable Class SinglePayLine
                 Bank += MAX_CREDITS * CDbl(m_settings.CoinValue)
             End If
 
-            m_backgrounds(0).Text = Credits.ToString
+            m_counters(0).Text = Credits.ToString
 
         End If
 
@@ -539,7 +539,7 @@ Public NotInheritable Class SinglePayLine
         If Credits < BetAmount Then
 
             BetAmount = 0
-            m_backgrounds(2).Text = "0"
+            m_counters(2).Text = "0"
 
             Info(DEFAULT_INFO)
 
@@ -552,7 +552,7 @@ Public NotInheritable Class SinglePayLine
             ' Otherwise the same stake is taken at once for the next spin.
             Credits -= BetAmount
 
-            m_backgrounds(0).Text = Credits.ToString
+            m_counters(0).Text = Credits.ToString
 
             Info(SPIN_INFO)
 
@@ -594,7 +594,7 @@ Public NotInheritable Class SinglePayLine
     Private Function EvaluateLine() As Integer
 
         Dim same As Boolean = True
-        Dim column As Integer = -1
+        Dim row As Integer = -1
 
         ' Compares the center symbols of reels 0-1 and 1-2, so three reels are assumed.
         Dim x As Integer = 0
@@ -615,9 +615,9 @@ Public NotInheritable Class SinglePayLine
 
             ' if all symbols are the same (i.e.blanks or a win)
 
-            If Not Reel.Blanks Then column = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
+            If Not Reel.Blanks Then row = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
             If Reel.Blanks Then
-                If Not Reel.IsBlank(Reel.SymbolAt(0, ReelData.SymbolLocation.Center)) Then column = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
+                If Not Reel.IsBlank(Reel.SymbolAt(0, ReelData.SymbolLocation.Center)) Then row = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
             End If
         Else
             Dim cherries As Integer
@@ -635,11 +635,11 @@ Public NotInheritable Class SinglePayLine
             Select Case cherries
                 Case 2
 
-                    column = PayTable(0).Length - 2
+                    row = PayTable(0).Length - 2
 
                 Case 1
 
-                    column = PayTable(0).Length - 1
+                    row = PayTable(0).Length - 1
 
                 Case Else
                     ' none found, does not matter...
@@ -647,17 +647,17 @@ Public NotInheritable Class SinglePayLine
             End Select
         End If
 
-        If column > -1 Then
+        If row > -1 Then
 
             ' Clear first, then highlight the single winning cell, which StartPayTable then
             ' flashes.
             DrawPayTable(-1)
 
-            DrawPayTable(BetAmount - 1, column)
+            DrawPayTable(BetAmount - 1, row)
 
             StartPayTable()
 
-            Return PayTable(BetAmount - 1)(column)
+            Return PayTable(BetAmount - 1)(row)
         Else
 
             Return 0
@@ -669,7 +669,7 @@ Public NotInheritable Class SinglePayLine
     Private Function EvaluateMixedLine() As Integer
 
         Dim same As Boolean = True
-        Dim column As Integer = -1
+        Dim row As Integer = -1
 
         Dim x As Integer = 0
         Do
@@ -687,7 +687,7 @@ Public NotInheritable Class SinglePayLine
         If same Then
 
             If Reel.Blanks Then
-                If Not Reel.IsBlank(Reel.SymbolAt(0, ReelData.SymbolLocation.Center)) Then column = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
+                If Not Reel.IsBlank(Reel.SymbolAt(0, ReelData.SymbolLocation.Center)) Then row = Reel.SymbolAt(0, ReelData.SymbolLocation.Center)
             End If
         Else
             Dim noBlanks As Boolean = True
@@ -703,18 +703,18 @@ Public NotInheritable Class SinglePayLine
             Next i
 
             ' Any mixed line with no blank pays the last row; a single blank pays nothing.
-            If noBlanks Then column = PayTable(0).Length - 1
+            If noBlanks Then row = PayTable(0).Length - 1
         End If
 
-        If column > -1 Then
+        If row > -1 Then
 
             DrawPayTable(-1)
 
-            DrawPayTable(BetAmount - 1, column)
+            DrawPayTable(BetAmount - 1, row)
 
             StartPayTable()
 
-            Return PayTable(BetAmount - 1)(column)
+            Return PayTable(BetAmount - 1)(row)
         Else
 
             Return 0
@@ -729,7 +729,7 @@ Public NotInheritable Class SinglePayLine
     Private Sub PayTableFlash(ByVal sender As Object, ByVal e As System.EventArgs)
 
         ' Odd ticks erase the table and even ticks redraw the winning cell held in
-        ' m_tmrPayTablePrevX/Y. The one-argument DrawPayTable leaves those fields unchanged.
+        ' m_payTablePrevX/Y. The one-argument DrawPayTable leaves those fields unchanged.
         m_paytableCycles += 1
 
         ' Disabled while drawing and re-enabled at the end so ticks cannot overlap.
@@ -741,7 +741,7 @@ Public NotInheritable Class SinglePayLine
 
         Else
 
-            DrawPayTable(m_tmrPayTablePrevX, m_tmrPayTablePrevY)
+            DrawPayTable(m_payTablePrevX, m_payTablePrevY)
 
         End If
 
@@ -786,11 +786,11 @@ Public NotInheritable Class SinglePayLine
 
         ' Erases the previously highlighted cell, then draws and records the new one. A column of
         ' -1 only erases.
-        If m_tmrPayTablePrevX <> -1 Then
+        If m_payTablePrevX <> -1 Then
 
-            If m_tmrPayTablePrevY = 0 Then
+            If m_payTablePrevY = 0 Then
 
-                Dim rctPayTable As Rectangle = New Rectangle(m_reelPoint(m_tmrPayTablePrevX).X, m_reelPoint(m_tmrPayTablePrevX).Y, REEL_WIDTH, REEL_HEIGHT_TOP)
+                Dim rctPayTable As Rectangle = New Rectangle(m_reelPoint(m_payTablePrevX).X, m_reelPoint(m_payTablePrevX).Y, REEL_WIDTH, REEL_HEIGHT_TOP)
 
                 rctDst = rctPayTable
 
@@ -798,7 +798,7 @@ Public NotInheritable Class SinglePayLine
 
             Else
 
-                Dim rctPayTable As Rectangle = New Rectangle(m_reelPoint(m_tmrPayTablePrevX).X, m_reelPoint(m_tmrPayTablePrevX).Y + REEL_HEIGHT_TOP + ((m_tmrPayTablePrevY - 1) * REEL_HEIGHT_CENTER), REEL_WIDTH, REEL_HEIGHT_CENTER)
+                Dim rctPayTable As Rectangle = New Rectangle(m_reelPoint(m_payTablePrevX).X, m_reelPoint(m_payTablePrevX).Y + REEL_HEIGHT_TOP + ((m_payTablePrevY - 1) * REEL_HEIGHT_CENTER), REEL_WIDTH, REEL_HEIGHT_CENTER)
 
                 rctDst = rctPayTable
 
@@ -845,8 +845,8 @@ Public NotInheritable Class SinglePayLine
 
         End If
 
-        m_tmrPayTablePrevY = row
-        m_tmrPayTablePrevX = column
+        m_payTablePrevY = row
+        m_payTablePrevX = column
 
     End Sub
 
@@ -928,13 +928,13 @@ Public NotInheritable Class SinglePayLine
         End If
 
         ' Buttons 0 to 3 stay disabled until EvaluateWin calls IncreaseDecrease.
-        Dim iReel As Integer = 0
+        Dim button As Integer = 0
         Do
 
-            m_imageStrips(iReel).Index = 2
+            m_imageStrips(button).Index = 2
 
-            iReel += 1
-        Loop Until iReel > 3
+            button += 1
+        Loop Until button > 3
 
         MyBase.Spin()
 
@@ -961,8 +961,8 @@ Public NotInheritable Class SinglePayLine
 
         If BetAmount > 0 Then BetAmount = 0
 
-        m_backgrounds(0).Text = Credits.ToString
-        m_backgrounds(2).Text = BetAmount.ToString
+        m_counters(0).Text = Credits.ToString
+        m_counters(2).Text = BetAmount.ToString
 
         ' All four buttons stay disabled until MoreMax adds credits.
         m_imageStrips(0).Index = 2
@@ -1008,8 +1008,8 @@ Public NotInheritable Class SinglePayLine
 
         End If
 
-        m_backgrounds(2).Text = BetAmount.ToString
-        m_backgrounds(0).Text = Credits.ToString
+        m_counters(2).Text = BetAmount.ToString
+        m_counters(0).Text = Credits.ToString
 
         IncreaseDecrease()
         DrawPayTable(BetAmount)
@@ -1028,8 +1028,8 @@ Public NotInheritable Class SinglePayLine
         BetAmount = MaxBet
         Credits -= creditsUsed
 
-        m_backgrounds(2).Text = BetAmount.ToString
-        m_backgrounds(0).Text = Credits.ToString
+        m_counters(2).Text = BetAmount.ToString
+        m_counters(0).Text = Credits.ToString
 
         DrawPayTable(BetAmount)
         Spin()
@@ -1135,7 +1135,7 @@ Public NotInheritable Class SinglePayLine
     ''' tracks the pointer. Being a structure, it is changed in place through m_holdImageStrip; a
     ''' copy would not carry changes back.
     ''' </summary>
-    Private Structure ClickState2
+    Private Structure HoldState
 
 #Region " Construction "
 

@@ -899,7 +899,7 @@ Namespace Casino.CardGame
 		''' card left. Aces are taken only when exactly one is left; the loop then runs from slot 14
 		''' (the joker) down to slot 2.
 		''' </summary>
-		Private Function IncrementQueueAllCards(ByVal totals() As Queue) As Cards.Deck.Card()
+		Private Function DequeueAllCards(ByVal totals() As Queue) As Cards.Deck.Card()
 			Dim values As New Queue, temp() As Cards.Deck.Card
 			If totals(1).Count = 1 Then values.Enqueue(totals(1).Dequeue)
 			For E As Integer = 14 To 2 Step -1
@@ -934,10 +934,10 @@ Namespace Casino.CardGame
 						.FrontCards(0) = CType(totals(14).Dequeue, Cards.Deck.Card)
 						.FrontCards(1) = CType(totals(1).Dequeue, Cards.Deck.Card)
 						' ToArray copies the three remaining aces without dequeuing them, and
-						' IncrementQueueAllCards then skips them because more than one ace is
+						' DequeueAllCards then skips them because more than one ace is
 						' left. So only the two other cards fill back slots 3 and 4.
 						totals(1).ToArray.CopyTo(.BackCards, 0)
-						IncrementQueueAllCards(totals).CopyTo(.BackCards, 3)
+						DequeueAllCards(totals).CopyTo(.BackCards, 3)
 						.FrontRanking = Cards.Poker.Rank.OnePair
 						.BackRanking = Cards.Poker.Rank.ThreeOfaKind
 					End If
@@ -973,7 +973,7 @@ Namespace Casino.CardGame
 				If CardQueuePoker(totals, 2, onePair) Then
 					With Me.CardHand(handNo)
 						fourOfaKind.CopyTo(.BackCards, 0)
-						.BackCards(4) = IncrementQueueAllCards(totals)(0)
+						.BackCards(4) = DequeueAllCards(totals)(0)
 						onePair.CopyTo(.FrontCards, 0)
 						.BackRanking = Cards.Poker.Rank.FourOfaKind
 						.FrontRanking = Cards.Poker.Rank.OnePair
@@ -981,7 +981,7 @@ Namespace Casino.CardGame
 					handSet = True
 				Else
 					' No pairs: keep the four of a kind together or split it into two pairs.
-					Dim totalCards() As Cards.Deck.Card = IncrementQueueAllCards(totals)
+					Dim totalCards() As Cards.Deck.Card = DequeueAllCards(totals)
 					Dim use As Boolean = False
 					With Me.CardHand(handNo)
 						' With no pair, the four stay together for twos to sixes. Sevens to tens
@@ -1040,7 +1040,7 @@ Namespace Casino.CardGame
 						threeOfaKind.CopyTo(.BackCards, 0)
 						.BackCards(3) = threeOfaKind2(2)
 					End If
-					.BackCards(4) = IncrementQueueAllCards(totals)(0)
+					.BackCards(4) = DequeueAllCards(totals)(0)
 					.BackRanking = Cards.Poker.Rank.ThreeOfaKind
 					.FrontRanking = Cards.Poker.Rank.OnePair
 				End With
@@ -1064,7 +1064,7 @@ Namespace Casino.CardGame
 							.FrontRanking = Cards.Poker.Rank.OnePair
 						End With
 					Else
-						Dim rest() As Cards.Deck.Card = IncrementQueueAllCards(totals)
+						Dim rest() As Cards.Deck.Card = DequeueAllCards(totals)
 						' Full house: keep it together only with a pair of twos and ace-king left over.
 						With Me.CardHand(handNo)
 							If twoPair(0)(0).FaceValue = FaceValue.Two AndAlso (rest(0).FaceValue = FaceValue.Ace OrElse rest(0).FaceValue = FaceValue.Joker) AndAlso rest(1).FaceValue = FaceValue.King Then
@@ -1085,7 +1085,7 @@ Namespace Casino.CardGame
 					Return True
 				Else
 					' Three of a kind only.
-					Dim rest() As Cards.Deck.Card = IncrementQueueAllCards(totals)
+					Dim rest() As Cards.Deck.Card = DequeueAllCards(totals)
 					With Me.CardHand(handNo)
 						' Index 1 is checked because, when the joker makes up the three aces, the
 						' joker sits at index 0.
@@ -1147,7 +1147,7 @@ Namespace Casino.CardGame
 					Array.Copy(twoCards(0), 0, .FrontCards, 0, 2)
 					Array.Copy(twoCards(1), 0, .BackCards, 0, 2)
 					Array.Copy(twoCards(2), 0, .BackCards, 2, 2)
-					.BackCards(4) = Me.IncrementQueueAllCards(totals)(0)
+					.BackCards(4) = Me.DequeueAllCards(totals)(0)
 					.BackRanking = Cards.Poker.Rank.TwoPair
 					.FrontRanking = Cards.Poker.Rank.OnePair
 				End With
@@ -1165,7 +1165,7 @@ Namespace Casino.CardGame
 				Next
 
 				Dim splitPairs As Boolean = False
-				Dim rest() As Cards.Deck.Card = Me.IncrementQueueAllCards(totals)
+				Dim rest() As Cards.Deck.Card = Me.DequeueAllCards(totals)
 
 				' Index 1 is tested because a pair of aces completed by the joker holds the joker
 				' at index 0. A pair of aces is always split.
@@ -1223,7 +1223,7 @@ Namespace Casino.CardGame
 			If Me.CardQueuePoker(totals, 2, onePair) Then
 				' Pair in the back, the two highest other cards in front.
 				With Me.CardHand(handNo)
-					rest = Me.IncrementQueueAllCards(totals)
+					rest = Me.DequeueAllCards(totals)
 					Array.Copy(rest, 0, .FrontCards, 0, 2)
 					onePair.CopyTo(.BackCards, 0)
 					Array.Copy(rest, 2, .BackCards, 2, 3)
@@ -1233,7 +1233,7 @@ Namespace Casino.CardGame
 			Else
 				' No pair: highest card in the back, the next two in front.
 				With Me.CardHand(handNo)
-					rest = Me.IncrementQueueAllCards(totals)
+					rest = Me.DequeueAllCards(totals)
 					' With no pair, the highest single card anchors the back and the next two go
 					' in front, so the front cannot outrank the back.
 					Array.Copy(rest, 1, .FrontCards, 0, 2)
@@ -1348,7 +1348,7 @@ Namespace Casino.CardGame
 					If run = 5 Then
 						Me.CardHand(handNo).FrontCards = pairCards
 						Me.CardHand(handNo).FrontRanking = Cards.Poker.Rank.OnePair
-						Me.IncrementQueueAllCards(totalFaceValues).CopyTo(Me.CardHand(handNo).BackCards, 0)
+						Me.DequeueAllCards(totalFaceValues).CopyTo(Me.CardHand(handNo).BackCards, 0)
 						hd = New Cards.Poker(Me.CardHand(handNo).BackCards, True)
 						Me.CardHand(handNo).BackCards = hd.Cards
 						Me.CardHand(handNo).BackRanking = hd.Ranking
@@ -1383,12 +1383,12 @@ Namespace Casino.CardGame
 				Dim highCard As Cards.Deck.Card
 				Select Case straightCards.Count
 					Case 5
-						Me.IncrementQueueAllCards(totalFaceValues).CopyTo(Me.CardHand(handNo).FrontCards, 0)
+						Me.DequeueAllCards(totalFaceValues).CopyTo(Me.CardHand(handNo).FrontCards, 0)
 						straightCards.ToArray.CopyTo(Me.CardHand(handNo).BackCards, 0)
 					' With six cards in the run, one end card joins the best leftover in front. An
 					' ace at either end is preferred for the front.
 					Case 6
-						highCard = Me.IncrementQueueAllCards(totalFaceValues)(0)
+						highCard = Me.DequeueAllCards(totalFaceValues)(0)
 						If CType(straightCards(0), Cards.Deck.Card).FaceValue = FaceValue.Ace Then
 							Me.CardHand(handNo).FrontCards(0) = CType(straightCards(0), Cards.Deck.Card)
 							Me.CardHand(handNo).FrontCards(1) = highCard
@@ -1685,7 +1685,7 @@ PutJokerBack:
 			Select Case suitRef(bestSuit).Count
 				Case 5
 					' Flush in the back, the other two cards in front.
-					rest = IncrementQueueAllCards(totalsCopy)
+					rest = DequeueAllCards(totalsCopy)
 					Me.CardHand(handNo).FrontCards = rest
 					suitRef(bestSuit).CopyTo(Me.CardHand(handNo).BackCards)
 					With Me.CardHand(handNo)
@@ -1698,7 +1698,7 @@ PutJokerBack:
 				' highest go in front.
 				Case 6, 7
 					If suitRef(bestSuit).Count = 6 Then
-						rest = IncrementQueueAllCards(totalsCopy)
+						rest = DequeueAllCards(totalsCopy)
 						If Cards.Poker.CompareCard(CType(suitRef(bestSuit)(0), Cards.Deck.Card), rest(0)) = 1 Then
 							Me.CardHand(handNo).FrontCards(0) = CType(suitRef(bestSuit)(0), Cards.Deck.Card)
 							Me.CardHand(handNo).FrontCards(1) = rest(0)
